@@ -1,0 +1,7 @@
+''' <summary>
+''' Start page; no page events are handled in this code-behind.
+''' </summary>
+Public Class index
+    Inherits System.Web.UI.Page
+
+End Class
