@@ -7,6 +7,11 @@ Partial Public Class DAL_Roster
 
 
     ''' <summary>
+    ''' Creates dbo.RTF2Text, which gives the plain text of an RTF note and leaves plain text as it is.
+    ''' </summary>
+    Const RTF_TEXT As String = "Create Function [dbo].[RTF2Text](@Rtf NVARCHAR(MAX)) RETURNS NVARCHAR(MAX) AS BEGIN  Declare @Out NVARCHAR(MAX)  Declare @i INT  Declare @Len INT  Declare @c NCHAR(1)  Declare @Word VARCHAR(50)  Declare @Skip INT  Declare @Depth INT  If LEFT(ISNULL(@Rtf, ''), 2) <> '{\' Return @Rtf  Set @Out = ''  Set @i = 1  Set @Len = LEN(@Rtf)  Set @Skip = 0  Set @Depth = 0  While @i <= @Len  BEGIN  Set @c = SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1   If @c = '{'  BEGIN  Set @Depth = @Depth + 1  If @Skip = 0 And (SUBSTRING(@Rtf, @i, 2) = '\*' Or SUBSTRING(@Rtf, @i, 8) = '\fonttbl' Or SUBSTRING(@Rtf, @i, 9) = '\colortbl' Or SUBSTRING(@Rtf, @i, 11) = '\stylesheet') Set @Skip = @Depth  End   Else If @c = '}'  BEGIN  If @Skip = @Depth Set @Skip = 0  Set @Depth = @Depth - 1  End   Else If @c = '\' And CHARINDEX(SUBSTRING(@Rtf, @i, 1), '\{}') > 0  BEGIN  If @Skip = 0 Set @Out = @Out + SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1  End   Else If @c = '\'  BEGIN  Set @Word = ''    While @i <= @Len And CHARINDEX(SUBSTRING(@Rtf, @i, 1), 'abcdefghijklmnopqrstuvwxyz') > 0  BEGIN  Set @Word = @Word + SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1  End    While @i <= @Len And CHARINDEX(SUBSTRING(@Rtf, @i, 1), '-0123456789') > 0  Set @i = @i + 1    If SUBSTRING(@Rtf, @i, 1) = ' ' Set @i = @i + 1    If @Skip = 0 And @Word In ('par', 'line') Set @Out = @Out + CHAR(13) + CHAR(10)  End   Else If @Skip = 0 And @c Not In (CHAR(13), CHAR(10)) Set @Out = @Out + @c  End  Return LTRIM(RTRIM(@Out)) End "
+
+    ''' <summary>
     ''' Brings the mobile-app schema up to date. Each step sits in its own Try, so a failing step
     ''' never stops the ones after it. Adding a column that already exists throws and is swallowed,
     ''' which lets the whole method run on every call.
@@ -1076,7 +1081,7 @@ Partial Public Class DAL_Roster
 
         Catch ex As Exception
 
-            Error_Log("Time  & Attendance", "DAL_Roster", "Make_Db_Updates", ex.ToString)
+            gen_seting.Error_Log("Time  & Attendance", "DAL_Roster", "Make_Db_Updates", ex.ToString)
 
         Finally
 

@@ -366,7 +366,7 @@ Partial Public Class DAL_Roster
                             gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getMonthRosters", "User:" + tokenA.User + vbCrLf + ex.ToString)
                         End Try
                         Try
-                            Roster_Period.PersonId = NullToStr(reader("PersonId"), "0")
+                            Roster_Period.PersonId = NullToStr(reader("PersonId"), , , , "0")
                             Roster_Period.Actual_Start = NullToStr(reader("Actual_Start"))
                             Roster_Period.Actual_End = NullToStr(reader("Actual_End"))
                             If Roster_Period.Actual_Start = "01/01/1900" Then

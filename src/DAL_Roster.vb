@@ -5,7 +5,14 @@ Imports System.Collections.Generic
 Partial Public Class DAL_Roster
 
     Dim SqlStmt As String
-    Dim gen_seting As General_Setting
+    Dim gen_seting As New General_Setting
+
+    ''' <summary>
+    ''' A new, unopened connection on the conStr connection string of Web.config.
+    ''' </summary>
+    Public Shared Function GetConnection() As SqlConnection
+        Return New SqlConnection(DALHelper.ConnectionString)
+    End Function
 
 
     ''' <summary>

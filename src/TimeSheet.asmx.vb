@@ -425,7 +425,10 @@ Public Class TimeSheet
     <WebMethod(EnableSession:=True)>
     Public Function DecrementSessionCounter() As Integer
 
-        DecrementSessionCounter = CInt(HttpContext.Current.Application("visitors_online") = (Convert.ToInt64(HttpContext.Current.Application("visitors_online")) - 1))
+        HttpContext.Current.Application.Lock()
+        HttpContext.Current.Application("visitors_online") = Convert.ToInt64(HttpContext.Current.Application("visitors_online")) - 1
+        DecrementSessionCounter = CInt(HttpContext.Current.Application("visitors_online"))
+        HttpContext.Current.Application.UnLock()
     End Function
 
     <WebMethod(EnableSession:=True)>

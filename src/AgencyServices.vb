@@ -1,0 +1,4 @@
+Public Class AgencyServices
+    Public Property RecordNumber As String
+    Public Property AgencyService As String
+End Class

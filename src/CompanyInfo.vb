@@ -1,0 +1,5 @@
+''' <summary>
+''' Used only as the type of a property; the code sets none of its members.
+''' </summary>
+Public Class CompanyInfo
+End Class

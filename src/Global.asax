@@ -1,0 +1,1 @@
+<%@ Application Inherits="TRACCS_WebService.Global_asax" %>

@@ -1,0 +1,1 @@
+<%@ WebService Class="TRACCS_WebService.TimeSheet" %>
