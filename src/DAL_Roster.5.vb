@@ -176,35 +176,7 @@ Partial Public Class DAL_Roster
                     reader = cmd.ExecuteReader()
 
                     While reader.Read()
-                        itm = New Roster_Info
-                        itm.Carer_code = NullToStr(reader("carer code"))
-                        If NullToStr(reader("client code")) = "!INTERNAL" Then
-                            itm.Client_code = "ADMIN"
-                        ElseIf NullToStr(reader("client code")) = "!MULTIPLE" Then
-                            itm.Client_code = NullToStr(reader("servicesetting"))
-                        Else
-                            itm.Client_code = NullToStr(reader("client code"))
-                        End If
-
-                        itm.Duration = Decimal_Time_Setting(NullToStr(reader("Duration")))
-                        itm.Program = NullToStr(reader("Program"))
-                        itm.Roster_Date = get_formated_date(NullToStr(reader("Date")))
-                        itm.ServiceType = NullToStr(reader("Service Type"))
-                        itm.Start_Time = NullToStr(reader("start time"))
-                        itm.DayNo = NullToStr(reader("Dayno"))
-                        itm.Monthno = NullToStr(reader("Monthno"))
-                        itm.YearNo = NullToStr(reader("YearNo"))
-                        itm.blockNo = Decimal_Time_Setting(NullToStr(reader("blockNo")))
-                        itm.Service_Detail = NullToStr(reader("Service Description"))
-                        itm.Notes = NullToStr(reader("notes"), , , , "-")
-                        itm.Roster_Type = NullToStr(reader("type"), , , , "0")
-                        itm.RecordNo = NullToStr(reader("RecordNo"))
-                        itm.Started = NullToStr(reader("Started"))
-                        itm.Completed = NullToStr(reader("Completed"))
-                        itm.Actual_Client_Code = NullToStr(reader("client code"))
-                        itm.servicesetting = NullToStr(reader("servicesetting"), , , , "-")
-                        itm.TA_LOGINMODE = NullToStr(reader("TA_LOGINMODE2"), , , , 0)
-                        itm.TA_EXCLUDEGEOLOCATION = NullToStr(reader("TA_EXCLUDEGEOLOCATION2"), , , , "-")
+                        itm = Map_Roster_Info(reader)
                         empList.Add(itm)
                     End While
 
