@@ -33,8 +33,8 @@ Public Class ServiceFixture
         start.EnvironmentVariables("FCGI_PORT") = "19080"
         start.EnvironmentVariables("SMTP_PORT") = "12525"
         Host = Process.Start(start)
-        AddHandler Host.OutputDataReceived, Sub(s, e) SyncLock Output : Output.AppendLine(e.Data) : End SyncLock
-        AddHandler Host.ErrorDataReceived, Sub(s, e) SyncLock Output : Output.AppendLine(e.Data) : End SyncLock
+        AddHandler Host.OutputDataReceived, AddressOf Collect
+        AddHandler Host.ErrorDataReceived, AddressOf Collect
         Host.BeginOutputReadLine()
         Host.BeginErrorReadLine()
 
@@ -44,10 +44,16 @@ Public Class ServiceFixture
             If DateTime.Now > until Then Throw New Exception("The service did not start: " & Output.ToString)
             Threading.Thread.Sleep(1000)
             Try
-                If CStr([Call]("Web_service_VersionNo", New With {})) <> "" Then Exit Do
+                If CStr([Call]("Web_service_VersionNo", New Dictionary(Of String, Object))) <> "" Then Exit Do
             Catch ex As WebException
             End Try
         Loop
+    End Sub
+
+    Private Sub Collect(sender As Object, e As DataReceivedEventArgs)
+        SyncLock Output
+            Output.AppendLine(e.Data)
+        End SyncLock
     End Sub
 
     ''' <summary>Runs a statement with parameters @p0, @p1, ... and returns the first value of its first row.</summary>
