@@ -256,7 +256,7 @@ Public Class JobTests2
         Assert.True(F.Call("Register_Device", New With {.StaffCode = t & "J22", .DeviceToken = "j22-device", .DeviceName = "Pixel", .DeviceType = "Android"}))
         Assert.Equal("J22", F.Sql("SELECT StaffCode FROM MTA_Devices WHERE DeviceToken = 'j22-device'"))
         Assert.True(F.Call("Pushups_Notification", New With {.StaffCode = t & "J22", .Message_Title = "Shift", .Message_Body = "J22 starts at nine"}))
-        Assert.Contains("J22 starts at nine", Rows(F.Call("getDevice_Reminders", New With {.UserID = t & "J22"})).Single()("Detail"))
+        Assert.Contains("J22 starts at nine", CStr(Rows(F.Call("getDevice_Reminders", New With {.UserID = t & "J22"})).Single()("Detail")))
 
         ' The 30-second timer makes the queued reminder active; the device gets it once.
         Dim active As List(Of Dictionary(Of String, Object))
@@ -266,7 +266,7 @@ Public Class JobTests2
             If active.Count > 0 OrElse DateTime.Now > until Then Exit Do
             Threading.Thread.Sleep(3000)
         Loop
-        Assert.Contains("J22 starts at nine", active.Single()("Detail"))
+        Assert.Contains("J22 starts at nine", CStr(active.Single()("Detail")))
         Assert.Empty(Rows(F.Call("getDevice_Active_Reminders", New With {.UserID = t & "J22"})))
     End Sub
 
