@@ -163,7 +163,9 @@ Partial Public Class EngineSession
             body()
         Catch ex As Exception When TypeOf ex Is SqlError OrElse TypeOf ex Is SqliteException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is OverflowException
             Dim msg = ex.Message
-            If TypeOf ex Is SqliteException Then msg = msg.Replace("SQLite Error " & DirectCast(ex, SqliteException).SqliteErrorCode & ": ", "").Trim("'"c)
+            If TypeOf ex Is SqliteException Then msg = Text.RegularExpressions.Regex.Replace(msg, "^SQLite Error \d+: '(.*)'\.?$", "$1", Text.RegularExpressions.RegexOptions.Singleline)
+            msg = Text.RegularExpressions.Regex.Replace(msg, "^no such column: ""?([^""]*)""?.*$", "Invalid column name '$1'.")
+            msg = Text.RegularExpressions.Regex.Replace(msg, "^no such table: (.*)$", "Invalid object name '$1'.")
             results.Add(New ResultItem With {.ErrorMessage = msg})
         Finally
             For Each t In requestTemps
@@ -242,7 +244,7 @@ Partial Public Class EngineSession
     Function ModuleDef(name As String, kind As String) As TSqlStatement
         Dim def As String
         Using cmd = conn.CreateCommand()
-            cmd.CommandText = "SELECT definition FROM __modules WHERE name = @n AND substr(type, 1, 1) = @k"
+            cmd.CommandText = "SELECT definition FROM __modules WHERE name = @n AND (type = 'P') = (@k = 'P')"
             cmd.Parameters.AddWithValue("@n", BareName(name))
             cmd.Parameters.AddWithValue("@k", kind)
             def = TryCast(cmd.ExecuteScalar(), String)
@@ -273,9 +275,10 @@ Partial Public Class EngineSession
     End Sub
 
     ''' <summary>Runs statements in a new cur; table variables made there are dropped after.</summary>
-    Function CallFrame(f As Frame, stmts As IList(Of TSqlStatement), Optional keep As String = Nothing) As Object
+    Function CallFrame(f As Frame, stmts As IList(Of TSqlStatement), Optional keep As String = Nothing, Optional isFunc As Boolean = False) As Object
         Dim saved = cur, nc = noCount
         cur = f
+        If keep IsNot Nothing OrElse isFunc Then noCount = True
         Try
             ExecList(stmts)
             Return f.ReturnValue
@@ -323,7 +326,7 @@ Partial Public Class EngineSession
         If rt Is Nothing Then Throw New SqlError("Cannot find scalar function '" & CStr(args(0)) & "'.")
         Dim sp = tParams, ss = tScope, sl = lastCols, rc = rowCount
         Try
-            Dim r = CallFrame(BindParams(f.Name.BaseIdentifier.Value, f.Parameters, FuncArgs(args.Skip(1))), f.StatementList.Statements)
+            Dim r = CallFrame(BindParams(f.Name.BaseIdentifier.Value, f.Parameters, FuncArgs(args.Skip(1))), f.StatementList.Statements, Nothing, True)
             Return ConvertTo(r, TypeText(rt.DataType))
         Finally
             tParams = sp : tScope = ss : lastCols = sl : rowCount = rc
@@ -448,10 +451,14 @@ Partial Public Class EngineSession
             Case TypeOf s Is SelectStatement : SelectStmt(DirectCast(s, SelectStatement))
             Case TypeOf s Is InsertStatement
                 Dim table As String = Nothing
-                Using cmd = Prepare(Function() InsertSql(DirectCast(s, InsertStatement).InsertSpecification, table))
+                Dim sql = ""
+                Using cmd = Prepare(Function()
+                                        sql = InsertSql(DirectCast(s, InsertStatement).InsertSpecification, table)
+                                        Return sql
+                                    End Function)
                     Changed(cmd.ExecuteNonQuery())
                 End Using
-                If rowCount > 0 AndAlso HasIdentity(table) IsNot Nothing Then
+                If rowCount > 0 AndAlso table IsNot Nothing AndAlso HasIdentity(table) IsNot Nothing Then
                     Using cmd = conn.CreateCommand()
                         cmd.CommandText = "SELECT last_insert_rowid()"
                         lastIdentity = CDec(CLng(cmd.ExecuteScalar()))

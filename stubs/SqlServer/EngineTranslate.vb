@@ -66,14 +66,14 @@ Partial Public Class EngineSession
     Function ColKinds(table As String) As Dictionary(Of String, String)
         Dim d As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         For Each c In TableInfo(table)
-            d(c(0)) = KindOf(c(1))
+            d(c(0)) = If(c(2) = "1" AndAlso c(1) = "INTEGER", "int", KindOf(c(1)))
         Next
         Return d
     End Function
 
     Function HasIdentity(table As String) As String
         For Each c In TableInfo(table)
-            If c(1) = "integer" AndAlso c(2) = "1" Then Return c(0)
+            If c(1).Equals("integer", StringComparison.OrdinalIgnoreCase) AndAlso c(2) = "1" Then Return c(0)
         Next
         Return Nothing
     End Function
@@ -662,7 +662,7 @@ Partial Public Class EngineSession
     Function ColumnSql(c As ColumnDefinition) As String
         Dim name = Q(c.ColumnIdentifier.Value)
         If c.DataType Is Nothing Then Throw New SqlError("Computed columns are not supported.")
-        Dim t = TypeText(c.DataType)
+        Dim t = TypeText(c.DataType).Replace("(max)", "")
         If c.IdentityOptions IsNot Nothing Then Return name & " integer PRIMARY KEY AUTOINCREMENT"
         Dim k = KindOf(t)
         If k = "decimal" Then t = t.Replace("(", "_real(") & If(t.Contains("("), "", "_real")
