@@ -18,6 +18,14 @@ Friend Module Data2
             client, carer, service, Today, start, duration, TimeSpan.Parse(start).TotalMinutes \ 5, d.Year, d.Month, d.Day))
     End Function
 
+    ''' <summary>
+    ''' One argument by its exact name: VB gives anonymous types of one name in any case the same
+    ''' spelling, and the service matches names case by case (PersonId, PersonID).
+    ''' </summary>
+    Public Function Arg(name As String, value As Object) As Dictionary(Of String, Object)
+        Return New Dictionary(Of String, Object) From {{name, value}}
+    End Function
+
     Public Function Rows(d As Object) As List(Of Dictionary(Of String, Object))
         Return CType(d, IEnumerable).Cast(Of Dictionary(Of String, Object)).ToList()
     End Function
@@ -54,12 +62,12 @@ Public Class JobTests2
         Dim mine = Rows(F.Call("getStaff_Recipient_Detail", New With {.AccountNo = t & "J13", .MobileFutureLimit = "15"})).Single()
         Assert.Equal("J13 CLIENT", mine("AccountNo"))
         Assert.Equal("HOME-555 013", mine("Phone_Numbers"))
-        Dim detail = Rows(F.Call("getRecipient_Detail", New With {.AccountNo = t & "J13 CLIENT"})).Single()
+        Dim detail = Rows(F.Call("getRecipient_Detail", Arg("AccountNo", t & "J13 CLIENT"))).Single()
         Assert.Equal("P13", detail("Personid"))
         Assert.Equal("1 Main St  Town 2000", detail("Addresses"))
         Assert.Equal("Key under mat", detail("Notes"))
-        Dim shown = F.Call("getRoster_Recipient", New With {.RecordNo = t & rec})
-        Dim all = Rows(F.Call("getRoster_RecipientAll", New With {.StaffCode = t & "J13"})).Single()
+        Dim shown = F.Call("getRoster_Recipient", Arg("RecordNo", t & rec))
+        Dim all = Rows(F.Call("getRoster_RecipientAll", Arg("StaffCode", t & "J13"))).Single()
         Assert.Equal(CStr(rec), all("RecordNo"))
         For Each r In {shown, all}
             Assert.Equal("Ann", r("FirstName"))
@@ -67,7 +75,7 @@ Public Class JobTests2
             Assert.Equal("09:30 - 10:00", r("Job_Timing"))
             Assert.Equal("coord13@mail.example", r("Cordinator_Email"))
         Next
-        Assert.Equal("AQID", F.Call("get_RecipientPhoto", New With {.PersonId = t & "P13"}))
+        Assert.Equal("AQID", F.Call("get_RecipientPhoto", Arg("PersonId", t & "P13")))
     End Sub
 
     <Fact>
@@ -99,10 +107,10 @@ Public Class JobTests2
         Dim task = F.Sql("INSERT INTO DataDomains (Domain, Description) VALUES ('TASK', 'J15 water plants'); SELECT @@IDENTITY")
         F.Sql("INSERT INTO Roster_TaskList (RosterID, TaskID, TaskComplete) VALUES (@p0, @p1, 1)", rec, CInt(task))
 
-        Dim one = Rows(F.Call("getTaskList", New With {.RecordNo = t & rec})).Single()
+        Dim one = Rows(F.Call("getTaskList", Arg("RecordNo", t & rec))).Single()
         Assert.Equal("J15 water plants", one("TaskDetail"))
         Assert.Equal("U", one("TaskCOmplete"))
-        Dim all = Rows(F.Call("getAllTaskList", New With {.carer_code = t & "J15"})).Single()
+        Dim all = Rows(F.Call("getAllTaskList", Arg("carer_code", t & "J15"))).Single()
         Assert.Equal(CStr(rec), all("RosterRecordNo"))
         Assert.Equal("J15 CLIENT", all("client_code"))
     End Sub
@@ -116,10 +124,10 @@ Public Class JobTests2
         F.Sql("INSERT INTO DataDomains (Domain, Description) VALUES ('CHECKITEMS', 'J16 gloves on')")
         Dim item = F.Sql("INSERT INTO DataDomains (Domain, Description, User1, User2, Embedded) VALUES ('DAILYCHECKLIST', 'J16 no fever', 'Daily Health Check', 'J16 TEAM', 1); SELECT @@IDENTITY")
 
-        Assert.Contains("J16 gloves on", Texts(F.Call("getCheckList", New With {.Fontra = t & "x"}), "ItemName"))
-        Assert.Contains("J16 no fever", Texts(F.Call("getDailyCheckList", New With {.Fontra = t & "x"}), "ListItem"))
+        Assert.Contains("J16 gloves on", Texts(F.Call("getCheckList", Arg("Fontra", t & "x")), "ItemName"))
+        Assert.Contains("J16 no fever", Texts(F.Call("getDailyCheckList", Arg("Fontra", t & "x")), "ListItem"))
         Assert.True(F.Call("addCheckList", New With {.StaffCode = t & "J16", .ItemIds = CStr(CInt(item))}))
-        Dim logged = Rows(F.Call("getDailyCheckList_log", New With {.StaffCode = t & "j16"})).Single()
+        Dim logged = Rows(F.Call("getDailyCheckList_log", Arg("StaffCode", t & "j16"))).Single()
         Assert.Equal("J16 no fever", logged("ListItem"))
         Assert.Equal(Today, logged("DateChecked"))
     End Sub
@@ -136,27 +144,27 @@ Public Class JobTests2
         F.Sql("INSERT INTO HumanResources (PersonID, [Group], Notes, User1) VALUES (@p0, 'PLANSTRATEGY', 'J17 cook with support', 'MEALS')", CStr(CInt(goal)))
         F.Sql("INSERT INTO DataDomains (Domain, Description) VALUES ('GOALOFCARE', 'J17 comfort')")
 
-        Dim p = Rows(F.Call("getGoalPlans", New With {.PersonId = t & "P17"})).Single()
+        Dim p = Rows(F.Call("getGoalPlans", Arg("PersonId", t & "P17"))).Single()
         Assert.Equal("J17 plan", p("Careplan_Name"))
         Assert.Equal("Walk daily", p("Goals")(0)("GoalName"))
         Assert.Equal("Walk with carer", p("Goals")(0)("Strategies")(0)("StrategyName"))
         Assert.Equal("WALKING", p("Goals")(0)("Strategies")(0)("Items")(0)("Activity"))
-        Assert.Contains("J17 comfort", Texts(F.Call("getShiftGoals", New With {.Fontra = t & "x"}), "Description"))
+        Assert.Contains("J17 comfort", Texts(F.Call("getShiftGoals", Arg("Fontra", t & "x")), "Description"))
         Dim byService = Rows(F.Call("get_Service_wise_Shift_goals", New With {.CarerCode = t & "J17", .MobileFutureLimit = "15"})).Single()
         Assert.Equal("J17 CLIENT", byService("AccountNo"))
         Assert.Equal("J17 CARE", byService("Service_Type"))
         Assert.Equal("Stay independent", byService("Shift_Goal"))
-        Dim shiftGoal = Rows(F.Call("get_Recipient_ShiftGoals", New With {.PersonID = t & "P17"})).Single()
+        Dim shiftGoal = Rows(F.Call("get_Recipient_ShiftGoals", Arg("PersonID", t & "P17"))).Single()
         Assert.Equal("J17 goal", shiftGoal("Name"))
         Assert.Equal("Stay independent", shiftGoal("Goal"))
-        Dim recipientGoal = Rows(F.Call("get_Recipient_Goals", New With {.PersonID = t & "P17"})).Single()
+        Dim recipientGoal = Rows(F.Call("get_Recipient_Goals", Arg("PersonID", t & "P17"))).Single()
         Assert.Equal("Stay independent", recipientGoal("Goal"))
         Assert.Equal("Cooking", recipientGoal("Activity"))
-        Dim strategy = Rows(F.Call("get_Recipient_Goals_Strategies", New With {.PersonID = t & "P17"})).Single()
+        Dim strategy = Rows(F.Call("get_Recipient_Goals_Strategies", Arg("PersonID", t & "P17"))).Single()
         Assert.Equal("Stay independent", strategy("Name"))
         Assert.Equal("J17 cook with support", strategy("Strategy"))
         Assert.Equal("MEALS", strategy("Activity"))
-        Assert.Contains("J17 cook with support", Texts(F.Call("get_Strategies", New With {.Fontra = t & "x"}), "Strategy"))
+        Assert.Contains("J17 cook with support", Texts(F.Call("get_Strategies", Arg("Fontra", t & "x")), "Strategy"))
     End Sub
 
     <Fact>
@@ -191,7 +199,7 @@ Public Class JobTests2
             .Program = "J19 PROGRAM", .No_Receipient = False, .IncidentSummary = "J19 fall"})
         Assert.Equal("J19 slipped on wet floor", F.Sql("SELECT Detail FROM History WHERE RecordNumber = @p0 AND ExtraDetail1 = 'RECIMNOTE' AND WhoCode = 'J19 CLIENT'", CInt(note)))
         Dim incident = F.Sql("SELECT RecordNumber FROM IM_Master WHERE PersonId = 'P19' AND ShortDesc = 'J19 fall' AND FullDesc = 'J19 slipped on wet floor' AND Status = 'OPEN'")
-        Assert.Equal("j19@mail.example", F.Call("get_Incident_Staff_Emails", New With {.IncidentNo = t & incident}))
+        Assert.Equal("j19@mail.example", F.Call("get_Incident_Staff_Emails", Arg("IncidentNo", t & incident)))
         Dim list = Rows(F.Call("get_Incident_DistributionLists", New With {.Recipient = t & "J19 CLIENT", .Program = "J19 PROGRAM", .ServiceType = "J19 CARE", .Location = "Kitchen"})).Single()
         Assert.Equal("J19 LEAD", list("Staff"))
     End Sub
@@ -206,11 +214,11 @@ Public Class JobTests2
             .StartKm = "100", .EndKM = "112", .Notes = "J20 to the shops", .OwnVehicle = True, .Mobile_Device = "Phone"})
         ' The travel starts when the shift ends (6 blocks of 5 minutes after 09:30).
         Assert.Equal("10:00", F.Sql("SELECT [Start Time] FROM Roster WHERE RecordNo = @p0 AND [Carer Code] = 'J20' AND [Service Type] = 'J20 KM' AND [Service Description] = 'J20 KM PAY' AND [Type] = 9", CInt(travel)))
-        Dim info = F.Call("getTravelInfo", New With {.RecordNo = t & travel})
+        Dim info = F.Call("getTravelInfo", Arg("RecordNo", t & travel))
         Assert.Equal("!INTERNAL", info("Client_Code"))
         Assert.Equal("12", info("KM"))
         Assert.Equal("J20 to the shops", info("Travel_Note"))
-        Assert.True(F.Call("KMAgainstTravelOnly", New With {.Staff_AccountNo = t & "J20"}))
+        Assert.True(F.Call("KMAgainstTravelOnly", Arg("Staff_AccountNo", t & "J20")))
     End Sub
 
     <Fact>
@@ -227,10 +235,10 @@ Public Class JobTests2
 
         Assert.Equal("J21 gate is locked", Rows(F.Call("getAlert_Messages", New With {.Recipient = t & "J21 CLIENT", .roster_date = Today})).Single()("Message_Content"))
         Assert.Equal("J21 gate is locked", Rows(F.Call("getStaffAlert_Messages", New With {.Staff = t & "J21", .roster_date = Today})).Single()("Message_Content"))
-        Dim group = Rows(F.Call("getAlertGroups", New With {.PersonID = t & "P21"})).Single()
+        Dim group = Rows(F.Call("getAlertGroups", Arg("PersonID", t & "P21"))).Single()
         Assert.Equal("J21 FALLS RISK", group("Group"))
         Assert.Equal("J21 FALLS RISK", group("Notes"))
-        Assert.Contains("J21 FALLS RISK", Texts(F.Call("getAllAlertGroups", New With {.Fontra = t & "x"}), "Group"))
+        Assert.Contains("J21 FALLS RISK", Texts(F.Call("getAllAlertGroups", Arg("Fontra", t & "x")), "Group"))
 
         Dim server = F.Sql("SELECT SMTPServer FROM Registration")
         F.Sql("UPDATE Registration SET SMTPServer = '127.0.0.1:12525'")
@@ -256,18 +264,18 @@ Public Class JobTests2
         Assert.True(F.Call("Register_Device", New With {.StaffCode = t & "J22", .DeviceToken = "j22-device", .DeviceName = "Pixel", .DeviceType = "Android"}))
         Assert.Equal("J22", F.Sql("SELECT StaffCode FROM MTA_Devices WHERE DeviceToken = 'j22-device'"))
         Assert.True(F.Call("Pushups_Notification", New With {.StaffCode = t & "J22", .Message_Title = "Shift", .Message_Body = "J22 starts at nine"}))
-        Assert.Contains("J22 starts at nine", CStr(Rows(F.Call("getDevice_Reminders", New With {.UserID = t & "J22"})).Single()("Detail")))
+        Assert.Contains("J22 starts at nine", CStr(Rows(F.Call("getDevice_Reminders", Arg("UserID", t & "J22"))).Single()("Detail")))
 
         ' The 30-second timer makes the queued reminder active; the device gets it once.
         Dim active As List(Of Dictionary(Of String, Object))
         Dim until = DateTime.Now.AddSeconds(75)
         Do
-            active = Rows(F.Call("getDevice_Active_Reminders", New With {.UserID = t & "J22"}))
+            active = Rows(F.Call("getDevice_Active_Reminders", Arg("UserID", t & "J22")))
             If active.Count > 0 OrElse DateTime.Now > until Then Exit Do
             Threading.Thread.Sleep(3000)
         Loop
         Assert.Contains("J22 starts at nine", CStr(active.Single()("Detail")))
-        Assert.Empty(Rows(F.Call("getDevice_Active_Reminders", New With {.UserID = t & "J22"})))
+        Assert.Empty(Rows(F.Call("getDevice_Active_Reminders", Arg("UserID", t & "J22"))))
     End Sub
 
     <Fact>
@@ -295,7 +303,7 @@ Public Class JobTests2
 
         ' %% separates statements.
         Assert.True(F.Call("Make_update", New With {.command = "UPDATE DataDomains SET Note = 'J24 set' WHERE Domain = 'J24DOMAIN'%%UPDATE DataDomains SET HACCCode = 'J24' WHERE Domain = 'J24DOMAIN'", .Fontra = t & "x"}))
-        Assert.Equal("J24 set", F.Call("getValue_public", New With {.SqlStmt = t & "SELECT Note FROM DataDomains WHERE HACCCode = 'J24'"}))
+        Assert.Equal("J24 set", F.Call("getValue_public", Arg("SqlStmt", t & "SELECT Note FROM DataDomains WHERE HACCCode = 'J24'")))
         Dim domain = Rows(F.Call("GetDomain_with_Criteria", New With {.Criteria = t & "Domain = 'J24DOMAIN'", .b_NoBlank = True, .s_Default = ""})).Single()
         Assert.Equal("J24 FIRST", domain("Description"))
     End Sub
