@@ -198,6 +198,7 @@ Partial Public Class EngineSession
             Case BinaryExpressionType.Modulo : Return "(" & a & " % " & c & ")"
             Case BinaryExpressionType.BitwiseAnd : Return "(" & a & " & " & c & ")"
             Case BinaryExpressionType.BitwiseOr : Return "(" & a & " | " & c & ")"
+            Case BinaryExpressionType.BitwiseXor : Return "((" & a & " | " & c & ") - (" & a & " & " & c & "))"
         End Select
         Throw New SqlError("Unsupported operator: " & b.BinaryExpressionType.ToString())
     End Function
