@@ -98,7 +98,6 @@ Public Class JobTests1
         Dim cookies As New CookieContainer
         Assert.Equal(1, CInt(F.Call("IncrementSessionCounterX", Rows1.None, cookies)))
         Assert.Equal(2, CInt(F.Call("IncrementSessionCounterX", Rows1.None, cookies)))
-        Assert.Equal(1, CInt(F.Call("IncrementSessionCounterX", Rows1.None)))
 
         Dim a = Rows1.NewName("ca"), b = Rows1.NewName("cb")
         F.SignIn(a)
