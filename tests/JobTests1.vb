@@ -206,11 +206,12 @@ Public Class JobTests1
         Assert.Equal(at("14:30"), logged("LODateTime", b))
         Assert.Equal(1.5, CDbl(logged("WorkDuration", b)), 3)
 
-        ' A sleepover: 22:00 to midnight, then the next day's 00:00 shift up to the time given.
+        ' A sleepover: 22:00 to midnight, then the next day's 00:00 shift up to the time given. (Dictionaries
+        ' where VB would give an anonymous type the spelling of an earlier one differing only in case.)
         Dim tomorrow = Date.Today.AddDays(1).ToString("yyyy/MM/dd", CultureInfo.InvariantCulture)
         Dim night = Rows1.AddShift(F, staff, client, Rows1.Today, "22:00", 24)
         Dim morning = Rows1.AddShift(F, staff, client, tomorrow, "00:00", 84)
-        Assert.True(F.Call("Process_SleepOver_Jobs", New With {.Recordno = tok & night, .cancel = False, .timeStamp = tomorrow & " 07:00", .latitude = "0", .longitude = "0", .location = "-"}))
+        Assert.True(F.Call("Process_SleepOver_Jobs", New Dictionary(Of String, Object) From {{"Recordno", tok & night}, {"cancel", False}, {"timeStamp", tomorrow & " 07:00"}, {"latitude", "-33.8"}, {"longitude", "151.2"}, {"location", "Home"}}))
         Assert.Equal("JOB COMPLETED", status(night))
         Assert.Equal(at("22:00"), logged("[DateTime]", night))
         Assert.Equal(Date.Today.AddDays(1), logged("LODateTime", night))
@@ -237,7 +238,7 @@ Public Class JobTests1
 
         Dim ride = Rows1.AddShift(F, staff, c2, Rows1.Today, "08:00", 6)
         F.Sql("INSERT INTO TransportDetail (RosterID, PickUpAddress1, DropOffAddress1, VehicleCode) VALUES (@p0, '3 Home Rd', '4 Centre Rd', 'BUS1')", ride)
-        Dim t1 = CType(F.Call("getTransport_Detail", New With {.Carer_Code = tok & staff}), Object()).Single(Function(r) r("RecordNo") = CStr(ride))
+        Dim t1 = CType(F.Call("getTransport_Detail", New Dictionary(Of String, Object) From {{"Carer_Code", tok & staff}}), Object()).Single(Function(r) r("RecordNo") = CStr(ride))
         Assert.Equal("3 Home Rd", t1("PickUpAddress1"))
         Assert.Equal("BUS1", t1("VehicleCode"))
         Assert.Equal(c2, t1("Client_Code"))
