@@ -1,10 +1,7 @@
-Imports System.Globalization
 Imports System.Text
 
 ''' <summary>Rows that several tests put in, and the lists the web methods answer.</summary>
 Friend Module Data2
-    Public ReadOnly Today As String = Date.Today.ToString("yyyy/MM/dd", CultureInfo.InvariantCulture)
-
     ''' <summary>An active recipient Ann Lee.</summary>
     Public Sub Client(f As ServiceFixture, accountNo As String, personId As String)
         f.Sql("INSERT INTO Recipients (UniqueID, AccountNo, FirstName, [Surname/Organisation], Active) VALUES (@p0, @p1, 'Ann', 'Lee', 1)", personId, accountNo)
