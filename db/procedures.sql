@@ -1,0 +1,247 @@
+-- Stored procedures and dbo functions that the service calls.
+Create Function [dbo].[Split]( @InputString                  VARCHAR(8000), @Delimiter                    VARCHAR(50))  RETURNS @Items TABLE (  Item   VARCHAR(8000)) AS BEGIN  If @Delimiter = ' '  BEGIN      SET @Delimiter = ','       SET @InputString = REPLACE(@InputString, ' ', @Delimiter)  End       If (@Delimiter Is NULL Or @Delimiter = '')      SET @Delimiter = ','       Declare @Item           VARCHAR(8000)  Declare @ItemList       VARCHAR(8000)  Declare @DelimIndex     INT  Set @ItemList = @InputString  Set @DelimIndex = CHARINDEX(@Delimiter, @ItemList, 0)  While (@DelimIndex != 0)  BEGIN       Set @Item = SUBSTRING(@ItemList, 0, @DelimIndex)       INSERT INTO @Items VALUES (@Item)                   Set @ItemList = SUBSTRING(@ItemList, @DelimIndex+1, LEN(@ItemList)-@DelimIndex)       Set @DelimIndex = CHARINDEX(@Delimiter, @ItemList, 0)  End  If @Item Is Not NULL  BEGIN       Set @Item = @ItemList       INSERT INTO @Items VALUES (@Item)  End   Else INSERT INTO @Items VALUES (@InputString)    Return    End
+GO
+CREATE FUNCTION dbo.RTF2Text (@Text varchar(max)) RETURNS varchar(max)
+AS
+BEGIN
+    -- Plain text stays as it is; RTF loses its groups of fonts/colours/styles, control words and braces.
+    IF LEFT(ISNULL(@Text, ''), 2) <> '{\' RETURN @Text
+    DECLARE @Out varchar(max), @i int, @j int, @n int, @c varchar(1), @Depth int, @Skip int
+    SET @Out = ''
+    SET @i = 1
+    SET @n = LEN(@Text)
+    SET @Depth = 0
+    SET @Skip = 0
+    WHILE @i <= @n
+    BEGIN
+        SET @c = SUBSTRING(@Text, @i, 1)
+        IF @c = '{'
+        BEGIN
+            SET @Depth = @Depth + 1
+            IF @Skip = 0 AND (SUBSTRING(@Text, @i + 1, 2) = '\*' OR SUBSTRING(@Text, @i + 1, 8) = '\fonttbl'
+                OR SUBSTRING(@Text, @i + 1, 9) = '\colortbl' OR SUBSTRING(@Text, @i + 1, 11) = '\stylesheet'
+                OR SUBSTRING(@Text, @i + 1, 5) = '\info')
+                SET @Skip = @Depth
+            SET @i = @i + 1
+        END
+        ELSE IF @c = '}'
+        BEGIN
+            IF @Skip = @Depth SET @Skip = 0
+            SET @Depth = @Depth - 1
+            SET @i = @i + 1
+        END
+        ELSE IF @c = '\'
+        BEGIN
+            SET @c = SUBSTRING(@Text, @i + 1, 1)
+            IF @c = '\' OR @c = '{' OR @c = '}'
+            BEGIN
+                IF @Skip = 0 SET @Out = @Out + @c
+                SET @i = @i + 2
+            END
+            ELSE IF @c = ''''
+                SET @i = @i + 4
+            ELSE
+            BEGIN
+                SET @j = @i + 1
+                WHILE @j <= @n AND CHARINDEX(SUBSTRING(@Text, @j, 1), 'abcdefghijklmnopqrstuvwxyz') > 0
+                    SET @j = @j + 1
+                IF @j = @i + 1 SET @j = @j + 1
+                WHILE @j <= @n AND CHARINDEX(SUBSTRING(@Text, @j, 1), '-0123456789') > 0
+                    SET @j = @j + 1
+                IF SUBSTRING(@Text, @j, 1) = ' ' SET @j = @j + 1
+                SET @i = @j
+            END
+        END
+        ELSE
+        BEGIN
+            IF @Skip = 0 SET @Out = @Out + @c
+            SET @i = @i + 1
+        END
+    END
+    RETURN @Out
+END
+GO
+CREATE FUNCTION dbo.getCoordinator_Email (@Code varchar(50), @Type varchar(20)) RETURNS varchar(255)
+AS
+BEGIN
+    -- The coordinator is named by DataDomains.Description; its HACCCode is the coordinator's staff code.
+    DECLARE @Coordinator varchar(100)
+    IF @Type = 'RECIPIENT'
+        SELECT @Coordinator = RECIPIENT_COORDINATOR FROM Recipients WHERE AccountNo = @Code
+    ELSE
+        SELECT @Coordinator = Coordinator FROM Staff WHERE AccountNo = @Code
+    RETURN (SELECT TOP 1 p.Detail FROM DataDomains d INNER JOIN Staff s ON s.AccountNo = d.HACCCode
+            INNER JOIN PhoneFaxOther p ON p.PersonID = s.UniqueID
+            WHERE d.Description = @Coordinator AND p.[Type] = '<EMAIL>')
+END
+GO
+CREATE FUNCTION dbo.getPrimaryAddress (@AccountNo varchar(50)) RETURNS varchar(max)
+AS
+BEGIN
+    RETURN (SELECT TOP 1 ISNULL(n.Address1, '') + ' ' + ISNULL(n.Suburb, '') + ' ' + ISNULL(n.Postcode, '')
+            FROM NamesAndAddresses n INNER JOIN Recipients r ON n.PersonID = r.UniqueID
+            WHERE r.AccountNo = @AccountNo ORDER BY n.PrimaryAddress DESC)
+END
+GO
+CREATE FUNCTION dbo.getBillTo (@ClientCode varchar(50), @Activity varchar(100)) RETURNS varchar(100)
+AS
+BEGIN
+    -- The biller of the recipient's service agreement for the activity, else the recipient.
+    RETURN ISNULL((SELECT TOP 1 s.ServiceBiller FROM ServiceOverview s INNER JOIN Recipients r ON s.PersonID = r.UniqueID
+                   WHERE r.AccountNo = @ClientCode AND s.[Service Type] = @Activity AND ISNULL(s.ServiceBiller, '') <> ''), @ClientCode)
+END
+GO
+Create procedure getMonthRoster2(@CarerCode varchar(Max),@username varchar(Max)) as begin    SELECT RecordNo,[carer code],[client code],servicesetting,[Date],Duration,Program,[Service Type], [Dayno],[Monthno],[YearNo],[blockNo],[Service Description],r.[notes],r.[type],KM ,r.billto as Debtor, isnull(itm.InfoOnly,0) as InfoOnly, isnull(itm.DisplayFeeInApp,0) as DisplayFeeInApp, isnull(itm.DisplayDebtorInApp,0) as DisplayDebtorInApp, isnull(re.ACCOUNTINGIDENTIFIER,'') as ACCOUNTINGIDENTIFIER, isnull(itm.ItemType,'') as ItemType, isnull(itm.minorgroup,'') as minorgroup  , isnull(ht.UserYesNo6,0) as MyOwnCarStatus, isnull(r.Disable_Shift_start_Alarm,0) as Disable_Shift_start_Alarm, isnull(r.Disable_Shift_End_Alarm,0) as Disable_Shift_End_Alarm , isnull(TA_MultiShift,0) as TA_MultiShift, ISNULL(lo.addressline1, '') + ' ' + ISNULL(lo.suburb, '') AS Address, CASE WHEN [start time] = '24:00' THEN '00:00' ELSE  replace([start time],'.',':') end as [start time], case when isnull(r.TA_EXCLUDEGEOLOCATION,'')='' then 0 else r.TA_EXCLUDEGEOLOCATION end as TA_EXCLUDEGEOLOCATION , case when isnull(itm.TA_EXCLUDEGEOLOCATION,'')='' then 0 else itm.TA_EXCLUDEGEOLOCATION end as TA_EXCLUDEGEOLOCATION2, CASE WHEN isnull(itm.appexclude1,'')='' then 0 else itm.appexclude1 end as appexclude1, CASE       WHEN ISNULL(itm.itemtype, '') <> '' THEN itm.itemtype      WHEN ISNULL(itm.billtext, '') <> '' THEN itm.billtext  ELSE itm.title END as MTAServiceType, (r.billqty * r.[unit bill rate]) +  CASE WHEN isnull(ht.GSTRate, 0) = 0 THEN 0  ELSE (r.billqty * r.[unit bill rate]) * (ht.GSTRate/100)  End as Fee, year(ez.lodatetime) as test, case when year(isnull(ez.DateTime, '1900')) = '1900' then 0 else 1 end as started, case when year(isnull(ez.lodatetime, '1900')) = '1900' then 0 else 1 end as completed, isnull(ez.datetime, 0 ) as started1, isnull(ez.lodatetime, 0 ) as completed1,  case        when isnull(r.TAMode,'')='' then               case                      when isnull(itm.TA_LOGINMODE,-1)=-1 then (select top 1 isnull(TMMode,0) from userinfo where name=@username and staffcode=@CarerCode)                     else itm.TA_LOGINMODE end       else r.TAMode  end  as TA_LOGINMODE2 , (SELECT top 1 Name  FROM HumanResources h with (nolock), Recipients rp with (nolock) WHERE  h.[Type] = 'RECIPTYPE' AND ISNULL(MobileAlert , 0) = 1    and h.PersonID=rp.UniqueID and rp.AccountNo=r.[Client Code]  ) AS [Group],  (SELECT  count(distinct h.name)  FROM HumanResources h with (nolock), Recipients rp with (nolock) WHERE  h.[Type] = 'RECIPTYPE' AND ISNULL(MobileAlert , 0) = 1   and h.PersonID=rp.UniqueID and rp.AccountNo=r.[Client Code]  ) as group_alerts, isnull(lo.RunsheetAlerts,'') as RunsheetAlerts, isnull(itm.ExcludeFromAppLogging,0) as ExcludeFromAppLogging, isnull(itm.ForceShiftReport,0) as ForceShiftReport, isnull(r.HasServiceNotes,0) as HasServiceNotes, re.UniqueID as PersonId, isnull(convert(varchar(16),ez.datetime,120),'') as Actual_Start, isnull(convert(varchar(16),ez.lodatetime,120),'') as Actual_End   from Roster r  INNER JOIN Recipients re ON re.accountno = r.[client code]  INNER JOIN itemtypes itm ON itm.Title=r.[Service Type] AND PROCESSCLASSIFICATION IN ('OUTPUT','EVENT')   INNER JOIN HumanResourceTypes ht ON r.[program]=ht.[name] And ht.[GROUP] = 'PROGRAMS'   INNER JOIN UserInfo us ON us.staffcode = r.[carer code]  LEFT JOIN eziTracker_Log ez ON ez.jobno = r.recordno  LEFT JOIN CSTDAOutlets lo ON lo.[name] = r.ServiceSetting  WHERE        [Carer Code] in (@CarerCode)  And abs(datediff(DY,date,getDate()))<= isnull(MobileFutureLimit,10)  AND isnull(itm.appexclude1,0)=0  order by [date] desc,[start time],RecordNo End
+GO
+Create procedure getBookingRoster(@CarerCode varchar(Max),@username varchar(Max), @RecordNo int =0) as begin  SELECT RecordNo,[carer code],[client code],servicesetting,[Date],Duration,Program,[Service Type],[Dayno],[Monthno],[YearNo],[blockNo],[Service Description],r.[notes],r.[type],KM ,r.billto as Debtor, isnull(itm.InfoOnly,0) as InfoOnly, isnull(itm.DisplayFeeInApp,0) as DisplayFeeInApp, isnull(itm.DisplayDebtorInApp,0) as DisplayDebtorInApp, isnull(itm.ItemType,'') as ItemType, isnull(itm.minorgroup,'') as minorgroup  , isnull(ht.UserYesNo6,0) as MyOwnCarStatus, isnull(r.Disable_Shift_start_Alarm,0) as Disable_Shift_start_Alarm, isnull(r.Disable_Shift_End_Alarm,0) as Disable_Shift_End_Alarm , isnull(TA_MultiShift,0) as TA_MultiShift, ISNULL(lo.addressline1, '') + ' ' + ISNULL(lo.suburb, '') AS Address, CASE WHEN [start time] = '24:00' THEN '00:00' ELSE [start time] end as [start time], case when isnull(r.TA_EXCLUDEGEOLOCATION,'')='' then 0 else r.TA_EXCLUDEGEOLOCATION end as TA_EXCLUDEGEOLOCATION , case when isnull(itm.TA_EXCLUDEGEOLOCATION,'')='' then 0 else itm.TA_EXCLUDEGEOLOCATION end as TA_EXCLUDEGEOLOCATION2, CASE WHEN isnull(itm.appexclude1,'')='' then 0 else itm.appexclude1 end as appexclude1, CASE       WHEN ISNULL(itm.itemtype, '') <> '' THEN itm.itemtype      WHEN ISNULL(itm.billtext, '') <> '' THEN itm.billtext  ELSE itm.title END as MTAServiceType, (r.billqty * r.[unit bill rate]) +  CASE WHEN isnull(ht.GSTRate, 0) = 0 THEN 0  ELSE (r.billqty * r.[unit bill rate]) * (ht.GSTRate/100)  End as Fee, year(ez.lodatetime) as test, case when year(isnull(ez.DateTime, '1900')) = '1900' then 0 else 1 end as started, case when year(isnull(ez.lodatetime, '1900')) = '1900' then 0 else 1 end as completed, isnull(ez.datetime, 0 ) as started1, isnull(ez.lodatetime, 0 ) as completed1,  case        when isnull(r.TAMode,'')='' then               case                      when isnull(itm.TA_LOGINMODE,-1)=-1 then (select top 1 isnull(TMMode,0) from userinfo where name=@username and staffcode=@CarerCode)                     else itm.TA_LOGINMODE end       else r.TAMode  end  as TA_LOGINMODE2 , (SELECT top 1 Name  FROM HumanResources h with (nolock), Recipients rp with (nolock) WHERE  h.[Type] = 'RECIPTYPE' AND ISNULL(MobileAlert , 0) = 1    and h.PersonID=rp.UniqueID and rp.AccountNo=r.[Client Code]  ) AS [Group],  (SELECT  count(distinct h.name)  FROM HumanResources h with (nolock), Recipients rp with (nolock) WHERE  h.[Type] = 'RECIPTYPE' AND ISNULL(MobileAlert , 0) = 1   and h.PersonID=rp.UniqueID and rp.AccountNo=r.[Client Code]  ) as group_alerts  from Roster r  INNER JOIN Recipients re ON re.accountno = r.[client code]  INNER JOIN itemtypes itm ON itm.Title=r.[Service Type] AND PROCESSCLASSIFICATION IN ('OUTPUT','EVENT')   INNER JOIN HumanResourceTypes ht ON r.[program]=ht.[name] And ht.[GROUP] = 'PROGRAMS'   INNER JOIN UserInfo us ON us.staffcode = r.[carer code]  LEFT JOIN eziTracker_Log ez ON ez.jobno = r.recordno  LEFT JOIN CSTDAOutlets lo ON lo.[name] = r.ServiceSetting  WHERE        [Carer Code] ='BOOKED'  and (RecordNo<@RecordNo or @RecordNo=0)   And abs(datediff(DY,date,getDate()))<= isnull(MobileFutureLimit,10)  AND isnull(itm.appexclude1,0)=0  AND re.branch IN (select stf_department from staff where AccountNo=@CarerCode) order by [date] desc,[start time],RecordNo   End
+
+GO
+CREATE PROCEDURE getRoster_date_wise (@CarerCode varchar(50), @username varchar(50), @RosterDate varchar(10))
+AS
+BEGIN
+    SELECT RecordNo, [carer code], [client code], servicesetting, [Date], Duration, Program, [Service Type], [Dayno], [Monthno], [YearNo], [blockNo], [Service Description], r.[notes], r.[type], KM,
+        isnull(itm.ItemType, '') as ItemType,
+        CASE WHEN [start time] = '24:00' THEN '00:00' ELSE replace([start time], '.', ':') END as [start time],
+        CASE WHEN isnull(r.TA_EXCLUDEGEOLOCATION, 0) = 1 OR isnull(itm.TA_EXCLUDEGEOLOCATION, 0) = 1 THEN 1 ELSE 0 END as TA_EXCLUDEGEOLOCATION2,
+        CASE WHEN ez.JobNo IS NOT NULL AND ez.LODateTime IS NULL THEN 1 ELSE 0 END as Started,
+        CASE WHEN ez.LODateTime IS NOT NULL THEN 1 ELSE 0 END as Completed,
+        CASE WHEN isnull(r.TAMode, '') = '' THEN
+            CASE WHEN isnull(itm.TA_LOGINMODE, -1) = -1 THEN (SELECT TOP 1 isnull(TMMode, 0) FROM UserInfo WHERE name = @username AND staffcode = @CarerCode)
+            ELSE itm.TA_LOGINMODE END
+        ELSE r.TAMode END as TA_LOGINMODE2,
+        (SELECT TOP 1 h.Name FROM HumanResources h, Recipients rp WHERE h.[Type] = 'RECIPTYPE' AND ISNULL(h.MobileAlert, 0) = 1 AND h.PersonID = rp.UniqueID AND rp.AccountNo = r.[Client Code]) AS [Group],
+        (SELECT count(DISTINCT h.Name) FROM HumanResources h, Recipients rp WHERE h.[Type] = 'RECIPTYPE' AND ISNULL(h.MobileAlert, 0) = 1 AND h.PersonID = rp.UniqueID AND rp.AccountNo = r.[Client Code]) as Group_Alerts
+    FROM Roster r
+        INNER JOIN ItemTypes itm ON itm.Title = r.[Service Type] AND ProcessClassification IN ('OUTPUT', 'EVENT')
+        LEFT JOIN eziTracker_Log ez ON ez.JobNo = r.RecordNo
+    WHERE r.[Carer Code] = @CarerCode AND r.[Date] = @RosterDate AND isnull(itm.appexclude1, 0) = 0
+    ORDER BY [start time], RecordNo
+END
+GO
+CREATE PROCEDURE get_Staff_Recipients (@Carer_Code varchar(50), @MobileFutureLimit int = 15)
+AS
+BEGIN
+    SELECT r.AccountNo, r.UniqueID as Personid, n.PrimaryAddress, n.GoogleAddress as googleaddress,
+        ISNULL(n.Address1, '') + ' ' + ISNULL(n.Address2, '') + ' ' + ISNULL(n.Suburb, '') + ' ' + ISNULL(n.Postcode, '') as Address,
+        ISNULL(n.Address1, '') + ' ' + ISNULL(n.Address2, '') as Simple_Address,
+        REPLACE(REPLACE(p.[Type], '<', ''), '>', '') + '-' + p.Detail as Phone,
+        r.SpecialConsiderations, r.Notes, isnull(r.PinCode, 0) as PinCode, r.ACCOUNTINGIDENTIFIER,
+        ISNULL(r.DateOfBirth, '1900-01-01') as DateOfBirth,
+        (SELECT TOP 1 h.User1 FROM HumanResources h WHERE h.[Group] = 'RECIPIENTGOALS' AND h.PersonID = r.UniqueID) as Shift_Goal
+    FROM Recipients r
+        LEFT JOIN NamesAndAddresses n ON n.PersonID = r.UniqueID AND n.PrimaryAddress = 1
+        LEFT JOIN PhoneFaxOther p ON p.PersonID = r.UniqueID AND p.PrimaryPhone = 1
+    WHERE r.AccountNo IN (SELECT [Client Code] FROM Roster WHERE [Carer Code] = @Carer_Code AND abs(datediff(dd, [Date], getDate())) <= @MobileFutureLimit)
+    ORDER BY r.AccountNo
+END
+GO
+CREATE PROCEDURE get_Roster_Recipients (@Carer_Code varchar(50))
+AS
+BEGIN
+    SELECT rst.RecordNo, rst.[Client Code] as AccountNo, rst.ServiceSetting as servicesetting, r.FirstName, r.[Surname/Organisation] as LastName,
+        r.PreferredName, r.Title as pTitle, isnull(itm.BillText, rst.[Service Type]) as ServiceType, itm.Title as title,
+        ISNULL(r.Mobility, '') as Mobility, isnull(rst.Notes, '') as RosterNotes, isnull(r.SpecialConsiderations, '') as SpecialConsiderations,
+        isnull(r.Careplanchange, 0) as Careplanchange, rst.[Start Time] as [start time], rst.Duration as duration,
+        r.RECIPIENT_COORDINATOR, dbo.getCoordinator_Email(rst.[Client Code], 'RECIPIENT') as Coordinator_Email,
+        isnull(r.PinCode, 0) as PinCode, ISNULL(r.DateOfBirth, '1900-01-01') as DateOfBirth
+    FROM Roster rst
+        LEFT JOIN Recipients r ON r.AccountNo = rst.[Client Code]
+        LEFT JOIN ItemTypes itm ON itm.Title = rst.[Service Type]
+    WHERE rst.[Carer Code] = @Carer_Code
+        AND abs(datediff(dd, rst.[Date], getDate())) <= isnull((SELECT TOP 1 MobileFutureLimit FROM UserInfo WHERE StaffCode = @Carer_Code), 10)
+    ORDER BY rst.[Date], rst.[Start Time], rst.RecordNo
+END
+GO
+CREATE PROCEDURE getAllTaskList (@carer_code varchar(50))
+AS
+BEGIN
+    SELECT t.RecordNo, t.RosterID, CASE WHEN t.TaskComplete = 1 THEN 'U' ELSE '-' END AS TaskCOmplete, d.Description AS TaskDetail, r.[Client Code]
+    FROM Roster_TaskList t
+        INNER JOIN DataDomains d ON t.TaskID = d.RecordNumber AND d.Domain = 'TASK'
+        INNER JOIN Roster r ON r.RecordNo = t.RosterID
+    WHERE r.[Carer Code] = @carer_code
+        AND abs(datediff(dd, r.[Date], getDate())) <= isnull((SELECT TOP 1 MobileFutureLimit FROM UserInfo WHERE StaffCode = @carer_code), 10)
+    ORDER BY t.RosterID, t.RecordNo
+END
+GO
+CREATE PROCEDURE get_Service_wise_Shift_goals (@CarerCode varchar(50), @MobileFutureLimit int = 15)
+AS
+BEGIN
+    -- The goals (HumanResources RECIPIENTGOALS) of each recipient, per service the worker gives them.
+    SELECT DISTINCT r.[Client Code] as AccountNo, r.[Service Type] as Service_Type, h.User1 as Shift_Goal
+    FROM Roster r
+        INNER JOIN Recipients re ON re.AccountNo = r.[Client Code]
+        INNER JOIN HumanResources h ON h.PersonID = re.UniqueID AND h.[Group] = 'RECIPIENTGOALS'
+    WHERE r.[Carer Code] = @CarerCode AND abs(datediff(dd, r.[Date], getDate())) <= @MobileFutureLimit
+END
+GO
+CREATE PROCEDURE GetPlanGoalStrategies (@PersonID varchar(50))
+AS
+BEGIN
+    -- Care plans are the recipient's CAREPLAN documents; goals (CAREPLANGOALS) hang on the plan's Doc_ID,
+    -- strategies (PLANSTRATEGY) on the goal's RecordNumber; a strategy's User1 is its activity.
+    SELECT d.Doc_ID as PlanNumber, d.Title as [Careplan Name], d.Doc_ID as QteHdrRecordNo, d.Created as DocStartDate,
+        g.RecordNumber as GoalId, g.User1 as Goal, s.RecordNumber as StrategyId, s.Notes as Strategy,
+        s.RecordNumber as ItemId, s.User1 as Activity
+    FROM Documents d
+        INNER JOIN HumanResources g ON g.PersonID = convert(varchar, d.Doc_ID) AND g.[Type] = 'CAREPLANGOALS'
+        INNER JOIN HumanResources s ON s.PersonID = convert(varchar, g.RecordNumber) AND s.[Group] = 'PLANSTRATEGY'
+    WHERE d.PersonID = @PersonID AND d.DocumentGroup = 'CAREPLAN' AND isnull(d.DeletedRecord, 0) = 0
+    ORDER BY d.Doc_ID, g.RecordNumber, s.RecordNumber
+END
+GO
+CREATE PROCEDURE get_Recipient_Goals (@PersonID varchar(50))
+AS
+BEGIN
+    SELECT User1 as goal, Notes as Activity FROM HumanResources
+    WHERE [Group] = 'RECIPIENTGOALS' AND PersonID = @PersonID ORDER BY RecordNumber
+END
+GO
+CREATE PROCEDURE get_Recipient_Goals_Strategies (@PersonID varchar(50))
+AS
+BEGIN
+    SELECT g.User1 as goal, s.Notes as strategy, s.User1 as Activity
+    FROM HumanResources g INNER JOIN HumanResources s ON s.PersonID = convert(varchar, g.RecordNumber) AND s.[Group] = 'PLANSTRATEGY'
+    WHERE g.[Group] = 'RECIPIENTGOALS' AND g.PersonID = @PersonID ORDER BY g.RecordNumber, s.RecordNumber
+END
+GO
+CREATE PROCEDURE get_Strategies
+AS
+BEGIN
+    SELECT g.User1 as goal, s.Notes as strategy, s.User1 as Activity
+    FROM HumanResources g INNER JOIN HumanResources s ON s.PersonID = convert(varchar, g.RecordNumber) AND s.[Group] = 'PLANSTRATEGY'
+    WHERE g.[Group] = 'RECIPIENTGOALS' ORDER BY g.RecordNumber, s.RecordNumber
+END
+GO
+CREATE PROCEDURE getOP_Case_NoteAll (@CarerCode varchar(50), @username varchar(50))
+AS
+BEGIN
+    -- The last 10 notes of each kind of every recipient the worker has shifts with.
+    SELECT * FROM (SELECT detaildate, PersonId, Creator, CASE LEFT(convert(varchar, Detail), 2) WHEN '{\' THEN dbo.RTF2Text(Detail) ELSE Detail END AS Detail,
+            ExtraDetail1, whocode, RANK() OVER (PARTITION BY whocode, ExtraDetail1 ORDER BY detaildate DESC) AS Rank
+        FROM History
+        WHERE ISNULL(PublishToApp, 0) = 1 AND ExtraDetail1 IN ('OPNOTE', 'CASENOTE', 'RECIMNOTE', 'SVCNOTE', 'CLINNOTE')
+            AND whocode IN (SELECT [Client Code] FROM Roster WHERE [Carer Code] = @CarerCode
+                AND abs(datediff(dd, [Date], getDate())) <= isnull((SELECT TOP 1 MobileFutureLimit FROM UserInfo WHERE StaffCode = @CarerCode), 10))) rs
+    WHERE Rank <= 10 ORDER BY whocode, detaildate DESC
+END
+GO
+CREATE PROCEDURE getOP_Case_NoteSingle (@CarerCode varchar(50), @username varchar(50), @RecipientsCodes varchar(max))
+AS
+BEGIN
+    -- As getOP_Case_NoteAll, for the recipients listed (comma separated) in @RecipientsCodes.
+    SELECT * FROM (SELECT detaildate, PersonId, Creator, CASE LEFT(convert(varchar, Detail), 2) WHEN '{\' THEN dbo.RTF2Text(Detail) ELSE Detail END AS Detail,
+            ExtraDetail1, whocode, RANK() OVER (PARTITION BY whocode, ExtraDetail1 ORDER BY detaildate DESC) AS Rank
+        FROM History
+        WHERE ISNULL(PublishToApp, 0) = 1 AND ExtraDetail1 IN ('OPNOTE', 'CASENOTE', 'RECIMNOTE', 'SVCNOTE', 'CLINNOTE')
+            AND whocode IN (SELECT Item FROM dbo.Split(@RecipientsCodes, ','))) rs
+    WHERE Rank <= 10 ORDER BY whocode, detaildate DESC
+END
+GO
+CREATE PROCEDURE sp_Register_MTA_Device (@StaffCode varchar(50), @DeviceToken varchar(500), @DeviceName varchar(100), @DeviceType varchar(50))
+AS
+BEGIN
+    DELETE FROM MTA_Devices WHERE DeviceToken = @DeviceToken
+    INSERT INTO MTA_Devices (StaffCode, DeviceToken, DeviceName, DeviceType) VALUES (@StaffCode, @DeviceToken, @DeviceName, @DeviceType)
+END
+GO
