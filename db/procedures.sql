@@ -103,7 +103,7 @@ BEGIN
         isnull(itm.ItemType, '') as ItemType,
         CASE WHEN [start time] = '24:00' THEN '00:00' ELSE replace([start time], '.', ':') END as [start time],
         CASE WHEN isnull(r.TA_EXCLUDEGEOLOCATION, 0) = 1 OR isnull(itm.TA_EXCLUDEGEOLOCATION, 0) = 1 THEN 1 ELSE 0 END as TA_EXCLUDEGEOLOCATION2,
-        CASE WHEN ez.JobNo IS NOT NULL AND ez.LODateTime IS NULL THEN 1 ELSE 0 END as Started,
+        CASE WHEN ez.JobNo IS NOT NULL THEN 1 ELSE 0 END as Started,
         CASE WHEN ez.LODateTime IS NOT NULL THEN 1 ELSE 0 END as Completed,
         CASE WHEN isnull(r.TAMode, '') = '' THEN
             CASE WHEN isnull(itm.TA_LOGINMODE, -1) = -1 THEN (SELECT TOP 1 isnull(TMMode, 0) FROM UserInfo WHERE name = @username AND staffcode = @CarerCode)
@@ -243,5 +243,108 @@ AS
 BEGIN
     DELETE FROM MTA_Devices WHERE DeviceToken = @DeviceToken
     INSERT INTO MTA_Devices (StaffCode, DeviceToken, DeviceName, DeviceType) VALUES (@StaffCode, @DeviceToken, @DeviceName, @DeviceType)
+END
+GO
+CREATE PROCEDURE Porocess_Start_Job (@RecordNo int, @cancel bit = 0, @timeStamp varchar(50) = '', @Latitude varchar(50) = '0', @Longitude varchar(50) = '0', @Location varchar(max) = '-')
+AS
+BEGIN
+    -- Logs the start of a shift once (eziTracker_Log) and marks the shift; cancel removes the start.
+    IF @cancel = 1
+    BEGIN
+        DELETE FROM eziTracker_Log WHERE JobNo = @RecordNo
+        UPDATE Roster SET ROS_PANZTEL_UPDATED = 0 WHERE RecordNo = @RecordNo
+        RETURN
+    END
+    IF EXISTS (SELECT JobNo FROM eziTracker_Log WHERE JobNo = @RecordNo) RETURN
+    DECLARE @t datetime
+    IF ISNULL(@timeStamp, '') = '' SET @t = getDate() ELSE SET @t = @timeStamp
+    INSERT INTO eziTracker_Log (PeopleID, SiteLoginID, DateTime, JobNo, RosteredStart, RosteredEnd, ErrorCode, Latitude_Start, Longitude_Start, Location_Start)
+    SELECT st.UniqueID, re.UniqueID, @t, ro.RecordNo, convert(datetime, ro.[Date] + ' ' + ro.[Start Time]),
+        dateadd(n, ro.Duration * 5, convert(datetime, ro.[Date] + ' ' + ro.[Start Time])), 0, @Latitude, @Longitude, @Location
+    FROM Roster ro INNER JOIN Staff st ON ro.[Carer Code] = st.AccountNo LEFT JOIN Recipients re ON ro.[Client Code] = re.AccountNo
+    WHERE ro.RecordNo = @RecordNo
+    UPDATE Roster SET ROS_PANZTEL_UPDATED = 1 WHERE RecordNo = @RecordNo
+END
+GO
+CREATE PROCEDURE Process_End_Job (@RecordNo int, @cancel bit = 0, @timeStamp varchar(50) = '', @Latitude varchar(50) = '0', @Longitude varchar(50) = '0', @Location varchar(max) = '-')
+AS
+BEGIN
+    -- Ends a shift at @timeStamp. When back-to-back shifts of the same worker and client (same setting for
+    -- group codes, breaks and travel left out) follow it and have begun by then, they are handled as one:
+    -- each gets its start logged, all end at their rostered end but the last, which ends at @timeStamp.
+    IF @cancel = 1
+    BEGIN
+        UPDATE eziTracker_Log SET LODateTime = NULL, WorkDuration = NULL WHERE JobNo = @RecordNo
+        RETURN
+    END
+    DECLARE @t datetime, @Date varchar(10), @Carer varchar(50), @Client varchar(50), @Setting varchar(100), @n int, @Job int
+    DECLARE @Jobs TABLE (JobNo int, s datetime, e datetime)
+    DECLARE @Chain TABLE (JobNo int, s datetime, e datetime)
+    IF ISNULL(@timeStamp, '') = '' SET @t = getDate() ELSE SET @t = @timeStamp
+    SET @Job = @RecordNo
+    SELECT @Date = [Date], @Carer = [Carer Code], @Client = [Client Code],
+        @Setting = CASE WHEN [Client Code] IN ('!MULTIPLE', '!INTERNAL') THEN isnull(ServiceSetting, '') ELSE '' END
+    FROM Roster WHERE RecordNo = @RecordNo
+    INSERT INTO @Jobs
+    SELECT RecordNo, convert(datetime, [Date] + ' ' + [Start Time]), dateadd(n, Duration * 5, convert(datetime, [Date] + ' ' + [Start Time]))
+    FROM Roster
+    WHERE [Date] = @Date AND [Carer Code] = @Carer AND [Client Code] = @Client
+        AND (CASE WHEN [Client Code] IN ('!MULTIPLE', '!INTERNAL') THEN isnull(ServiceSetting, '') ELSE '' END) = @Setting
+        AND [Type] NOT IN (9, 13, 14, 15) AND [Service Type] NOT IN (SELECT Title FROM ItemTypes WHERE isnull(MinorGroup, '') = 'BREAK')
+        AND RecordNo NOT IN (SELECT JobNo FROM eziTracker_Log WHERE LODateTime IS NOT NULL)
+        AND convert(datetime, [Date] + ' ' + [Start Time]) <= @t
+    INSERT INTO @Chain SELECT JobNo, s, e FROM @Jobs WHERE JobNo = @RecordNo
+    SET @n = 0
+    WHILE @n < (SELECT count(*) FROM @Chain)
+    BEGIN
+        SET @n = (SELECT count(*) FROM @Chain)
+        INSERT INTO @Chain SELECT JobNo, s, e FROM @Jobs
+        WHERE s = (SELECT max(e) FROM @Chain) AND JobNo NOT IN (SELECT JobNo FROM @Chain)
+    END
+    IF @n > 1
+    BEGIN
+        INSERT INTO eziTracker_Log (PeopleID, SiteLoginID, DateTime, JobNo, RosteredStart, RosteredEnd, ErrorCode, Latitude_Start, Longitude_Start, Location_Start)
+        SELECT (SELECT TOP 1 UniqueID FROM Staff WHERE AccountNo = @Carer), (SELECT TOP 1 UniqueID FROM Recipients WHERE AccountNo = @Client),
+            s, JobNo, s, e, 0, @Latitude, @Longitude, @Location
+        FROM @Chain WHERE JobNo NOT IN (SELECT JobNo FROM eziTracker_Log)
+        UPDATE Roster SET ROS_PANZTEL_UPDATED = 1 WHERE RecordNo IN (SELECT JobNo FROM @Chain)
+        SELECT TOP 1 @Job = JobNo FROM @Chain ORDER BY s DESC
+        UPDATE eziTracker_Log SET LODateTime = RosteredEnd, WorkDuration = datediff(n, RosteredStart, RosteredEnd) / 60.0,
+            Latitude_End = @Latitude, Longitude_End = @Longitude, Location_End = @Location
+        WHERE JobNo IN (SELECT JobNo FROM @Chain) AND JobNo <> @Job AND LODateTime IS NULL
+    END
+    UPDATE eziTracker_Log SET LODateTime = @t, WorkDuration = datediff(n, DateTime, @t) / 60.0,
+        Latitude_End = @Latitude, Longitude_End = @Longitude, Location_End = @Location
+    WHERE JobNo = @Job
+END
+GO
+CREATE PROCEDURE Process_Sleepover (@RecordNo int, @cancel bit = 0, @Latitude varchar(50) = '0', @Longitude varchar(50) = '0', @Location varchar(max) = '-', @timeStamp varchar(50) = '')
+AS
+BEGIN
+    -- An overnight stay is a shift ending at midnight and the same worker and client's shift starting
+    -- 00:00 next day: the first (with the shifts run on from it) is started if need be and ended at
+    -- midnight, the next-day one started at midnight and ended at @timeStamp (if that is not after
+    -- midnight, at its time of day on the next day).
+    IF @cancel = 1
+    BEGIN
+        UPDATE eziTracker_Log SET LODateTime = NULL, WorkDuration = NULL WHERE JobNo = @RecordNo
+        RETURN
+    END
+    DECLARE @t datetime, @Start varchar(20), @Next varchar(10), @Midnight varchar(20), @Carer varchar(50), @Client varchar(50), @Job int
+    IF ISNULL(@timeStamp, '') = '' SET @t = getDate() ELSE SET @t = @timeStamp
+    SELECT @Start = [Date] + ' ' + [Start Time], @Next = convert(varchar(10), dateadd(dd, 1, convert(datetime, [Date])), 111),
+        @Carer = [Carer Code], @Client = [Client Code]
+    FROM Roster WHERE RecordNo = @RecordNo
+    IF @Next IS NULL RETURN
+    SET @Midnight = @Next + ' 00:00'
+    EXEC Porocess_Start_Job @RecordNo, 0, @Start, @Latitude, @Longitude, @Location
+    EXEC Process_End_Job @RecordNo, 0, @Midnight, @Latitude, @Longitude, @Location
+    SELECT TOP 1 @Job = RecordNo FROM Roster WHERE [Date] = @Next AND [Carer Code] = @Carer AND [Client Code] = @Client AND [Start Time] = '00:00'
+    IF @Job IS NULL RETURN
+    IF EXISTS (SELECT JobNo FROM eziTracker_Log WHERE JobNo = @Job) RETURN
+    EXEC Porocess_Start_Job @Job, 0, @Midnight, @Latitude, @Longitude, @Location
+    IF @t <= convert(datetime, @Midnight) SET @t = dateadd(dd, 1, @t)
+    SET @Start = convert(varchar(19), @t, 120)
+    EXEC Process_End_Job @Job, 0, @Start, @Latitude, @Longitude, @Location
 END
 GO
