@@ -56,11 +56,7 @@ Partial Public Class DAL_Roster
             Return False
         End Try
     End Function
-    Public Function Login_User(User As String, Password As String) As UserInfo
-        Dim UserDetail As UserInfo = New UserInfo
-
-        Try
-            SqlStmt = "Select RecNum as UserId, Name,Password,staffcode,TimeSheet,Recipients,isnull(TMMode,0) as TMMode " &
+    Private Const Login_Select As String = "Select RecNum as UserId, Name,Password,staffcode,TimeSheet,Recipients,isnull(TMMode,0) as TMMode " &
             ",isnull(RecipientDocFolder,'') as RecipientDocFolder,isnull(TAMode,0) as TAMode,isnull(AllowSetTime,0) as AllowSetTime,isnull(MobileFutureLimit,0) as MobileFutureLimit" &
             ",isnull(AllowPicUpload,0) as AllowPicUpload,isnull((select valtanex4 from registration),'') as valtanex4" &
             ",isnull((select StaffLocationUpdateInterval from registration),5) as StaffLocationUpdateInterval" & _
@@ -74,7 +70,12 @@ Partial Public Class DAL_Roster
             ",isnull(MTAAutRefreshOnLogin,0) as MTAAutRefreshOnLogin " & _
             ",isnull(Enable_Shift_Start_Alarm,0) as Enable_Shift_Start_Alarm " & _
             ",isnull(AllowMTASaveUserPass,1) as AllowMTASaveUserPass " & _
-            " From userinfo where  upper(name)=@user and convert(varchar,isnull(enddate,'2099/01/01'),111) >= convert(varchar,getDate(),111)"
+            " From userinfo where convert(varchar,isnull(enddate,'2099/01/01'),111) >= convert(varchar,getDate(),111)"
+    Public Function Login_User(User As String, Password As String) As UserInfo
+        Dim UserDetail As UserInfo = New UserInfo
+
+        Try
+            SqlStmt = Login_Select & " and upper(name)=@user"
 
 
             Using SqlConn As SqlConnection = GetConnection()
@@ -86,68 +87,7 @@ Partial Public Class DAL_Roster
                     If DRead.Read Then
                         If DecryptValue(DRead("Password")).ToUpper = Password.ToUpper Or _
                            DRead("Password").ToString.ToUpper = Password.ToUpper Then
-                            UserDetail.Login = True
-                            UserDetail.Receipient = NullToStr(DRead("Recipients"), False, False, 0, "0")
-                            UserDetail.Staffcode = NullToStr(DRead("Staffcode"), False, False, 0, "")
-                            UserDetail.TimeSheet = NullToStr(DRead("TimeSheet"), False, False, 0, "0")
-                            UserDetail.UserId = NullToStr(DRead("UserId"), False, False, 0, "0")
-                            UserDetail.UserName = NullToStr(DRead("Name"), False, False, 0, "0")
-                            UserDetail.Password = "G7Xt" & NullToStr(DRead("Password"), False, False, 0, "0")
-                            UserDetail.TMMode = DRead("TMMode").ToString
-                            UserDetail.RecipientDocFolder = DRead("RecipientDocFolder").ToString
-                            UserDetail.TAMode = DRead("TAMode").ToString
-                            UserDetail.AllowSetTime = DRead("AllowSetTime").ToString
-                            UserDetail.MobileFutureLimit = DRead("MobileFutureLimit")
-                            UserDetail.AllowPicUpload = DRead("AllowPicUpload")
-                            UserDetail.StaffLocationUpdateInterval = DRead("StaffLocationUpdateInterval")
-                            UserDetail.MobileIncident = DRead("MobileIncident")
-                            UserDetail.mobilegeocodelimit = DRead("mobilegeocodelimit")
-                            UserDetail.Apply_Goe_Location_Setting = DRead("Apply_Goe_Location_Setting")
-                            UserDetail.UserSessionLimit = NullToStr(DRead("UserSessionLimit"), False, False, 0, "10")
-                            UserDetail.Enable_Shift_End_Alarm = NullToStr(DRead("Enable_Shift_End_Alarm"), False, False, 0, "0")
-                            UserDetail.ShowClientPhoneInApp = NullToStr(DRead("ShowClientPhoneInApp"), False, False, 0, "0")
-                            UserDetail.CheckAlertInterval = NullToStr(DRead("CheckAlertInterval"), False, False, 0, "5")
-                            UserDetail.RosterRequested = NullToStr(DRead("RosterRequested"), False, False, 0, "0")
-                            UserDetail.EnableRosterDelivery = NullToStr(DRead("EnableRosterDelivery"), False, False, 0, "0")
-                            UserDetail.MinimumInternetSpeedForOnline = NullToStr(DRead("MinimumInternetSpeedForOnline"), False, False, 0, "10")
-                            UserDetail.AllowLeaveEntry = NullToStr(DRead("AllowLeaveEntry"), False, False, 0, "0")
-                            UserDetail.GeolocateEnabled = NullToStr(DRead("GeolocateEnabled"), False, False, 0, "0")
-                            UserDetail.AllowViewBookings = NullToStr(DRead("AllowViewBookings"), False, False, 0, "0")
-                            UserDetail.EnableViewNoteCases = NullToStr(DRead("EnableViewNoteCases"), False, False, 0, "0")
-                            UserDetail.MTAAutRefreshOnLogin = NullToStr(DRead("MTAAutRefreshOnLogin"), False, False, 0, "0")
-                            UserDetail.Enable_Shift_Start_Alarm = NullToStr(DRead("Enable_Shift_Start_Alarm"), False, False, 0, "0")
-                            UserDetail.AllowMTASaveUserPass = NullToStr(DRead("AllowMTASaveUserPass"), False, False, 0, "1")
-                            If DRead("valtanex4") = "" Then
-                                UserDetail.Total_No_of_Usrs = 0
-                            Else
-                                UserDetail.Total_No_of_Usrs = Right(DecryptValue(DecryptValue(DRead("valtanex4"))), 3)
-                            End If
-
-                            If DRead.IsClosed = False Then
-                                DRead.Close()
-                            End If
-                            Dim gen As Random = New Random()
-                            UserDetail.Security_Token = gen.Next().ToString.Substring(1, 3) & get_Security_Token(User)
-
-                            System.Web.HttpContext.Current.Application.Lock()
-                            lst_active_users = System.Web.HttpContext.Current.Application("Sessions")
-                            Try
-                                Dim i As Integer = 0
-                                Do While (i < lst_active_users.Count)
-                                    If lst_active_users.Item(i).ToUpper = User.ToUpper Then
-                                        lst_active_users.RemoveAt(i)
-                                    Else
-                                        i = i + 1
-                                    End If
-                                Loop
-                            Catch Err As Exception
-                            End Try
-                            lst_active_users.Add(User.ToUpper)
-                            ' MAKE SURE VISITOR NUMBER DOESN'T GO NEGATIVE
-                            System.Web.HttpContext.Current.Application("visitors_online") = IIf(lst_active_users.Count < 0, 0, lst_active_users.Count)
-                            UserDetail.Connected_Users = System.Web.HttpContext.Current.Application("visitors_online")
-                            System.Web.HttpContext.Current.Application("Sessions") = lst_active_users
-                            System.Web.HttpContext.Current.Application.UnLock()
+                            Login_Fill(DRead, UserDetail, User)
 
                         Else
                             UserDetail.Login = False
@@ -164,6 +104,74 @@ Partial Public Class DAL_Roster
         End Try
         Return UserDetail
     End Function
+    ''' <summary>
+    ''' Fills UserDetail for a signed-in user from a row read with Login_Select: settings, a new
+    ''' Security_Token and the user in Application("Sessions")/("visitors_online"). Closes DRead.
+    ''' </summary>
+    Private Sub Login_Fill(DRead As SqlDataReader, UserDetail As UserInfo, User As String)
+        UserDetail.Login = True
+        UserDetail.Receipient = NullToStr(DRead("Recipients"), False, False, 0, "0")
+        UserDetail.Staffcode = NullToStr(DRead("Staffcode"), False, False, 0, "")
+        UserDetail.TimeSheet = NullToStr(DRead("TimeSheet"), False, False, 0, "0")
+        UserDetail.UserId = NullToStr(DRead("UserId"), False, False, 0, "0")
+        UserDetail.UserName = NullToStr(DRead("Name"), False, False, 0, "0")
+        UserDetail.Password = "G7Xt" & NullToStr(DRead("Password"), False, False, 0, "0")
+        UserDetail.TMMode = DRead("TMMode").ToString
+        UserDetail.RecipientDocFolder = DRead("RecipientDocFolder").ToString
+        UserDetail.TAMode = DRead("TAMode").ToString
+        UserDetail.AllowSetTime = DRead("AllowSetTime").ToString
+        UserDetail.MobileFutureLimit = DRead("MobileFutureLimit")
+        UserDetail.AllowPicUpload = DRead("AllowPicUpload")
+        UserDetail.StaffLocationUpdateInterval = DRead("StaffLocationUpdateInterval")
+        UserDetail.MobileIncident = DRead("MobileIncident")
+        UserDetail.mobilegeocodelimit = DRead("mobilegeocodelimit")
+        UserDetail.Apply_Goe_Location_Setting = DRead("Apply_Goe_Location_Setting")
+        UserDetail.UserSessionLimit = NullToStr(DRead("UserSessionLimit"), False, False, 0, "10")
+        UserDetail.Enable_Shift_End_Alarm = NullToStr(DRead("Enable_Shift_End_Alarm"), False, False, 0, "0")
+        UserDetail.ShowClientPhoneInApp = NullToStr(DRead("ShowClientPhoneInApp"), False, False, 0, "0")
+        UserDetail.CheckAlertInterval = NullToStr(DRead("CheckAlertInterval"), False, False, 0, "5")
+        UserDetail.RosterRequested = NullToStr(DRead("RosterRequested"), False, False, 0, "0")
+        UserDetail.EnableRosterDelivery = NullToStr(DRead("EnableRosterDelivery"), False, False, 0, "0")
+        UserDetail.MinimumInternetSpeedForOnline = NullToStr(DRead("MinimumInternetSpeedForOnline"), False, False, 0, "10")
+        UserDetail.AllowLeaveEntry = NullToStr(DRead("AllowLeaveEntry"), False, False, 0, "0")
+        UserDetail.GeolocateEnabled = NullToStr(DRead("GeolocateEnabled"), False, False, 0, "0")
+        UserDetail.AllowViewBookings = NullToStr(DRead("AllowViewBookings"), False, False, 0, "0")
+        UserDetail.EnableViewNoteCases = NullToStr(DRead("EnableViewNoteCases"), False, False, 0, "0")
+        UserDetail.MTAAutRefreshOnLogin = NullToStr(DRead("MTAAutRefreshOnLogin"), False, False, 0, "0")
+        UserDetail.Enable_Shift_Start_Alarm = NullToStr(DRead("Enable_Shift_Start_Alarm"), False, False, 0, "0")
+        UserDetail.AllowMTASaveUserPass = NullToStr(DRead("AllowMTASaveUserPass"), False, False, 0, "1")
+        If DRead("valtanex4") = "" Then
+            UserDetail.Total_No_of_Usrs = 0
+        Else
+            UserDetail.Total_No_of_Usrs = Right(DecryptValue(DecryptValue(DRead("valtanex4"))), 3)
+        End If
+
+        If DRead.IsClosed = False Then
+            DRead.Close()
+        End If
+        Dim gen As Random = New Random()
+        UserDetail.Security_Token = gen.Next().ToString.Substring(1, 3) & get_Security_Token(User)
+
+        System.Web.HttpContext.Current.Application.Lock()
+        lst_active_users = System.Web.HttpContext.Current.Application("Sessions")
+        Try
+            Dim i As Integer = 0
+            Do While (i < lst_active_users.Count)
+                If lst_active_users.Item(i).ToUpper = User.ToUpper Then
+                    lst_active_users.RemoveAt(i)
+                Else
+                    i = i + 1
+                End If
+            Loop
+        Catch Err As Exception
+        End Try
+        lst_active_users.Add(User.ToUpper)
+        ' MAKE SURE VISITOR NUMBER DOESN'T GO NEGATIVE
+        System.Web.HttpContext.Current.Application("visitors_online") = IIf(lst_active_users.Count < 0, 0, lst_active_users.Count)
+        UserDetail.Connected_Users = System.Web.HttpContext.Current.Application("visitors_online")
+        System.Web.HttpContext.Current.Application("Sessions") = lst_active_users
+        System.Web.HttpContext.Current.Application.UnLock()
+    End Sub
     Public Function AllowableChar(ByVal s_Char As String, ByVal i_BaseFilter As Integer, Optional ByVal s_ExtraChar As String = "") As Boolean
         If (Asc(s_Char) = 8) Then
             Return True
