@@ -98,10 +98,11 @@ Partial Public Class DAL_Roster
     End Function
 
     ''' <summary>
-    ''' Signs in the active user of Login_Select &amp; Where (with @v = Value) as Login_User does; Login = False when none.
+    ''' Signs in the active user of Login_Select &amp; Where (with @v = Value) as Login_User does; Login = False when none or Value is blank.
     ''' </summary>
     Private Function Login_Where(Where As String, Value As String, Caller As String) As UserInfo
         Dim UserDetail As UserInfo = New UserInfo
+        If Trim(If(Value, "")) = "" Then Return UserDetail
         Try
             SqlStmt = Login_Select & Where
             Using SqlConn As SqlConnection = GetConnection()
