@@ -1,65 +1,7 @@
 -- Stored procedures and dbo functions that the service calls.
 Create Function [dbo].[Split]( @InputString                  VARCHAR(8000), @Delimiter                    VARCHAR(50))  RETURNS @Items TABLE (  Item   VARCHAR(8000)) AS BEGIN  If @Delimiter = ' '  BEGIN      SET @Delimiter = ','       SET @InputString = REPLACE(@InputString, ' ', @Delimiter)  End       If (@Delimiter Is NULL Or @Delimiter = '')      SET @Delimiter = ','       Declare @Item           VARCHAR(8000)  Declare @ItemList       VARCHAR(8000)  Declare @DelimIndex     INT  Set @ItemList = @InputString  Set @DelimIndex = CHARINDEX(@Delimiter, @ItemList, 0)  While (@DelimIndex != 0)  BEGIN       Set @Item = SUBSTRING(@ItemList, 0, @DelimIndex)       INSERT INTO @Items VALUES (@Item)                   Set @ItemList = SUBSTRING(@ItemList, @DelimIndex+1, LEN(@ItemList)-@DelimIndex)       Set @DelimIndex = CHARINDEX(@Delimiter, @ItemList, 0)  End  If @Item Is Not NULL  BEGIN       Set @Item = @ItemList       INSERT INTO @Items VALUES (@Item)  End   Else INSERT INTO @Items VALUES (@InputString)    Return    End
 GO
-CREATE FUNCTION dbo.RTF2Text (@Text varchar(max)) RETURNS varchar(max)
-AS
-BEGIN
-    -- Plain text stays as it is; RTF loses its groups of fonts/colours/styles, control words and braces.
-    IF LEFT(ISNULL(@Text, ''), 2) <> '{\' RETURN @Text
-    DECLARE @Out varchar(max), @i int, @j int, @n int, @c varchar(1), @Depth int, @Skip int
-    SET @Out = ''
-    SET @i = 1
-    SET @n = LEN(@Text)
-    SET @Depth = 0
-    SET @Skip = 0
-    WHILE @i <= @n
-    BEGIN
-        SET @c = SUBSTRING(@Text, @i, 1)
-        IF @c = '{'
-        BEGIN
-            SET @Depth = @Depth + 1
-            IF @Skip = 0 AND (SUBSTRING(@Text, @i + 1, 2) = '\*' OR SUBSTRING(@Text, @i + 1, 8) = '\fonttbl'
-                OR SUBSTRING(@Text, @i + 1, 9) = '\colortbl' OR SUBSTRING(@Text, @i + 1, 11) = '\stylesheet'
-                OR SUBSTRING(@Text, @i + 1, 5) = '\info')
-                SET @Skip = @Depth
-            SET @i = @i + 1
-        END
-        ELSE IF @c = '}'
-        BEGIN
-            IF @Skip = @Depth SET @Skip = 0
-            SET @Depth = @Depth - 1
-            SET @i = @i + 1
-        END
-        ELSE IF @c = '\'
-        BEGIN
-            SET @c = SUBSTRING(@Text, @i + 1, 1)
-            IF @c = '\' OR @c = '{' OR @c = '}'
-            BEGIN
-                IF @Skip = 0 SET @Out = @Out + @c
-                SET @i = @i + 2
-            END
-            ELSE IF @c = ''''
-                SET @i = @i + 4
-            ELSE
-            BEGIN
-                SET @j = @i + 1
-                WHILE @j <= @n AND CHARINDEX(SUBSTRING(@Text, @j, 1), 'abcdefghijklmnopqrstuvwxyz') > 0
-                    SET @j = @j + 1
-                IF @j = @i + 1 SET @j = @j + 1
-                WHILE @j <= @n AND CHARINDEX(SUBSTRING(@Text, @j, 1), '-0123456789') > 0
-                    SET @j = @j + 1
-                IF SUBSTRING(@Text, @j, 1) = ' ' SET @j = @j + 1
-                SET @i = @j
-            END
-        END
-        ELSE
-        BEGIN
-            IF @Skip = 0 SET @Out = @Out + @c
-            SET @i = @i + 1
-        END
-    END
-    RETURN @Out
-END
+Create Function [dbo].[RTF2Text](@Rtf NVARCHAR(MAX)) RETURNS NVARCHAR(MAX) AS BEGIN  Declare @Out NVARCHAR(MAX)  Declare @i INT  Declare @Len INT  Declare @c NCHAR(1)  Declare @Word VARCHAR(50)  Declare @Skip INT  Declare @Depth INT  If LEFT(ISNULL(@Rtf, ''), 2) <> '{\' Return @Rtf  Set @Out = ''  Set @i = 1  Set @Len = LEN(@Rtf)  Set @Skip = 0  Set @Depth = 0  While @i <= @Len  BEGIN  Set @c = SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1   If @c = '{'  BEGIN  Set @Depth = @Depth + 1  If @Skip = 0 And (SUBSTRING(@Rtf, @i, 2) = '\*' Or SUBSTRING(@Rtf, @i, 8) = '\fonttbl' Or SUBSTRING(@Rtf, @i, 9) = '\colortbl' Or SUBSTRING(@Rtf, @i, 11) = '\stylesheet') Set @Skip = @Depth  End   Else If @c = '}'  BEGIN  If @Skip = @Depth Set @Skip = 0  Set @Depth = @Depth - 1  End   Else If @c = '\' And CHARINDEX(SUBSTRING(@Rtf, @i, 1), '\{}') > 0  BEGIN  If @Skip = 0 Set @Out = @Out + SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1  End   Else If @c = '\'  BEGIN  Set @Word = ''    While @i <= @Len And CHARINDEX(SUBSTRING(@Rtf, @i, 1), 'abcdefghijklmnopqrstuvwxyz') > 0  BEGIN  Set @Word = @Word + SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1  End    While @i <= @Len And CHARINDEX(SUBSTRING(@Rtf, @i, 1), '-0123456789') > 0  Set @i = @i + 1    If SUBSTRING(@Rtf, @i, 1) = ' ' Set @i = @i + 1    If @Skip = 0 And @Word In ('par', 'line') Set @Out = @Out + CHAR(13) + CHAR(10)  End   Else If @Skip = 0 And @c Not In (CHAR(13), CHAR(10)) Set @Out = @Out + @c  End  Return LTRIM(RTRIM(@Out)) End
 GO
 CREATE FUNCTION dbo.getCoordinator_Email (@Code varchar(50), @Type varchar(20)) RETURNS varchar(255)
 AS
