@@ -26,7 +26,7 @@ dotnet "$RUN/sqlserver/SqlServer.dll" "$DB_FILE" "$SQL_PORT" "$ROOT/db/schema.sq
 PIDS+=($!)
 for _ in $(seq 1 120); do grep -q listening "$RUN/sqlserver.log" && break; kill -0 "${PIDS[0]}" || { cat "$RUN/sqlserver.log"; exit 1; }; sleep 0.5; done
 
-python3 -m aiosmtpd -n -l "127.0.0.1:$SMTP_PORT" > "$RUN/smtp.log" 2>&1 &
+/usr/bin/python3 -u -m aiosmtpd -n -l "127.0.0.1:$SMTP_PORT" > "$RUN/smtp.log" 2>&1 &
 SMTP_PID=$!
 
 fastcgi-mono-server4 /applications=/:"$ROOT/src" /socket=tcp:127.0.0.1:"$FCGI_PORT" > "$RUN/fastcgi.log" 2>&1 &

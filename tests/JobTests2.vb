@@ -237,13 +237,7 @@ Public Class JobTests2
         Assert.Equal("J21 FALLS RISK", group("Notes"))
         Assert.Contains("J21 FALLS RISK", Texts(F.Call("getAllAlertGroups", Arg("Fontra", t & "x")), "Group"))
 
-        Dim server = F.Sql("SELECT SMTPServer FROM Registration")
-        F.Sql("UPDATE Registration SET SMTPServer = '127.0.0.1:12525'")
-        Try
-            Assert.True(F.Call("SendEmail_Alerts", New With {.Recipient = t & "J21 CLIENT", .s_StaffCode = "J21", .operatorid = "j21"}))
-        Finally
-            F.Sql("UPDATE Registration SET SMTPServer = @p0", server)
-        End Try
+        Assert.True(F.Call("SendEmail_Alerts", New With {.Recipient = t & "J21 CLIENT", .s_StaffCode = "J21", .operatorid = "j21"}))
         Dim mail = ""
         For i = 1 To 20
             mail = File.ReadAllText(Path.Combine(F.Root, ".run", "smtp.log"))

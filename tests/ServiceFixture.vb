@@ -31,7 +31,6 @@ Public Class ServiceFixture
         start.EnvironmentVariables("DB_FILE") = Path.Combine(Path.GetTempPath(), "traccs-test-" & Guid.NewGuid.ToString("N") & ".db")
         start.EnvironmentVariables("WEB_PORT") = WebPort.ToString
         start.EnvironmentVariables("FCGI_PORT") = "19080"
-        start.EnvironmentVariables("SMTP_PORT") = "12525"
         Host = Process.Start(start)
         AddHandler Host.OutputDataReceived, AddressOf Collect
         AddHandler Host.ErrorDataReceived, AddressOf Collect
