@@ -1,15 +1,14 @@
 #!/usr/bin/env bash
 # Builds and starts the web service here: the SQL Server stand-in (stubs/SqlServer) on a database
 # made from db/*.sql, and src/ served by fastcgi-mono-server4 behind nginx on 127.0.0.1.
-# Settings (environment): WEB_PORT (8080), FCGI_PORT (9000), SMTP_PORT (25),
+# Settings (environment): WEB_PORT (8080), FCGI_PORT (9000),
 # DB_FILE (.run/traccs.db; a new file is built from db/*.sql). The SQL port is the one in the
-# conStr of src/Web.config. Ctrl+C (or SIGTERM) stops everything.
+# conStr of src/Web.config; mail goes to a receiver on 127.0.0.1:25. Ctrl+C (or SIGTERM) stops everything.
 set -euo pipefail
 ROOT="$(cd "$(dirname "$0")" && pwd)"
 RUN="$ROOT/.run"
 WEB_PORT="${WEB_PORT:-8080}"
 FCGI_PORT="${FCGI_PORT:-9000}"
-SMTP_PORT="${SMTP_PORT:-25}"
 DB_FILE="${DB_FILE:-$RUN/traccs.db}"
 SQL_PORT="$(grep -o 'Data Source=[^;]*' "$ROOT/src/Web.config" | grep -o '[0-9]*$')"
 mkdir -p "$RUN"
@@ -26,7 +25,7 @@ dotnet "$RUN/sqlserver/SqlServer.dll" "$DB_FILE" "$SQL_PORT" "$ROOT/db/schema.sq
 PIDS+=($!)
 for _ in $(seq 1 120); do grep -q listening "$RUN/sqlserver.log" && break; kill -0 "${PIDS[0]}" || { cat "$RUN/sqlserver.log"; exit 1; }; sleep 0.5; done
 
-/usr/bin/python3 -u -m aiosmtpd -n -l "127.0.0.1:$SMTP_PORT" > "$RUN/smtp.log" 2>&1 &
+/usr/bin/python3 -u -m aiosmtpd -n -l 127.0.0.1:25 > "$RUN/smtp.log" 2>&1 &
 SMTP_PID=$!
 
 fastcgi-mono-server4 /applications=/:"$ROOT/src" /socket=tcp:127.0.0.1:"$FCGI_PORT" > "$RUN/fastcgi.log" 2>&1 &
