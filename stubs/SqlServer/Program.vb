@@ -56,6 +56,9 @@ Module Program
                 Next
             Next
             Return True
+        Catch ex As Exception
+            Console.Error.WriteLine(ex.Message)
+            Return False
         Finally
             session.Close()
         End Try
