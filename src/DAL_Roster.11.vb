@@ -70,12 +70,12 @@ Partial Public Class DAL_Roster
             ",isnull(MTAAutRefreshOnLogin,0) as MTAAutRefreshOnLogin " & _
             ",isnull(Enable_Shift_Start_Alarm,0) as Enable_Shift_Start_Alarm " & _
             ",isnull(AllowMTASaveUserPass,1) as AllowMTASaveUserPass " & _
-            " From userinfo where convert(varchar,isnull(enddate,'2099/01/01'),111) >= convert(varchar,getDate(),111)"
+            " From userinfo where  upper(name)=@user and convert(varchar,isnull(enddate,'2099/01/01'),111) >= convert(varchar,getDate(),111)"
     Public Function Login_User(User As String, Password As String) As UserInfo
         Dim UserDetail As UserInfo = New UserInfo
 
         Try
-            SqlStmt = Login_Select & " and upper(name)=@user"
+            SqlStmt = Login_Select
 
 
             Using SqlConn As SqlConnection = GetConnection()

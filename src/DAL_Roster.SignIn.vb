@@ -6,7 +6,7 @@ Partial Public Class DAL_Roster
     ''' Signs in the active user whose staff PIN is PinCode, as Login_User does; no match gives Login = False.
     ''' </summary>
     Public Function Login_Staff_PinCode(ByVal PinCode As String) As UserInfo
-        Return Login_Where(" and staffcode in (select AccountNo from Staff where PinCode=@v)", PinCode, "Login_Staff_PinCode")
+        Return Login_Where("select u.Name from UserInfo u inner join Staff s on u.StaffCode=s.AccountNo where s.PinCode=@v", PinCode, "Login_Staff_PinCode")
     End Function
 
     ''' <summary>
@@ -14,9 +14,9 @@ Partial Public Class DAL_Roster
     ''' of their shifts that is started and not ended.
     ''' </summary>
     Public Function Login_PinCode_With_Processing_Job(ByVal PinCode As String) As UserInfo
-        Return Login_Where(" and staffcode in (select s.AccountNo from Staff s where s.PinCode=@v and exists (" &
+        Return Login_Where("select u.Name from UserInfo u inner join Staff s on u.StaffCode=s.AccountNo where s.PinCode=@v and exists (" &
             "select 1 from eziTracker_Log e inner join Roster r on e.JobNo=r.RecordNo" &
-            " where r.[Carer Code]=s.AccountNo and e.[DateTime] is not null and e.LODateTime is null))", PinCode, "Login_PinCode_With_Processing_Job")
+            " where r.[Carer Code]=s.AccountNo and e.[DateTime] is not null and e.LODateTime is null)", PinCode, "Login_PinCode_With_Processing_Job")
     End Function
 
     ''' <summary>
@@ -24,8 +24,8 @@ Partial Public Class DAL_Roster
     ''' already checked the person with Microsoft.
     ''' </summary>
     Public Function Login_user_with_Microsoft(ByVal email As String) As UserInfo
-        Return Login_Where(" and staffcode in (select s.AccountNo from Staff s inner join PhoneFaxOther p on s.UniqueID=p.PersonID" &
-            " where p.Type='<EMAIL>' and upper(p.Detail)=@v)", If(email, "").Trim.ToUpper, "Login_user_with_Microsoft")
+        Return Login_Where("select u.Name from UserInfo u inner join Staff s on u.StaffCode=s.AccountNo inner join PhoneFaxOther p on s.UniqueID=p.PersonID" &
+            " where p.Type='<EMAIL>' and upper(p.Detail)=@v", If(email, "").Trim.ToUpper, "Login_user_with_Microsoft")
     End Function
 
     ''' <summary>
@@ -36,7 +36,7 @@ Partial Public Class DAL_Roster
         Dim token As Security_Token = Check_Security_Token(Fontra)
         If Not Authenticate_Security_Token(token.User, token.p) Then Return Nothing
         If Signature_Matches(Signature, "select Signature from UserInfo where Name=@v", token.Parameter_Value) Then
-            Return Login_Where(" and Name=@v", token.Parameter_Value, "Login_User_Signature")
+            Return Login_Where("select Name from UserInfo where Name=@v", token.Parameter_Value, "Login_User_Signature")
         End If
         Return New UserInfo
     End Function
@@ -98,20 +98,35 @@ Partial Public Class DAL_Roster
     End Function
 
     ''' <summary>
-    ''' Signs in the active user of Login_Select &amp; Where (with @v = Value) as Login_User does; Login = False when none or Value is blank.
+    ''' Signs in, as Login_User does, the active user among those that NameStmt (with @v = Value) names;
+    ''' Login = False when none or Value is blank.
     ''' </summary>
-    Private Function Login_Where(Where As String, Value As String, Caller As String) As UserInfo
+    Private Function Login_Where(NameStmt As String, Value As String, Caller As String) As UserInfo
         Dim UserDetail As UserInfo = New UserInfo
         If Trim(If(Value, "")) = "" Then Return UserDetail
         Try
-            SqlStmt = Login_Select & Where
             Using SqlConn As SqlConnection = GetConnection()
-                Using SqlCmd As New SqlCommand(SqlStmt, SqlConn)
+                SqlConn.Open()
+                Dim Names As New List(Of String)
+                Using SqlCmd As New SqlCommand(NameStmt, SqlConn)
                     SqlCmd.Parameters.AddWithValue("@v", If(Value, ""))
-                    SqlConn.Open()
-                    Dim DRead As SqlDataReader = SqlCmd.ExecuteReader
-                    If DRead.Read Then Login_Fill(DRead, UserDetail, DRead("Name").ToString)
+                    Using DRead As SqlDataReader = SqlCmd.ExecuteReader
+                        Do While DRead.Read
+                            Names.Add(NullToStr(DRead("Name")))
+                        Loop
+                    End Using
                 End Using
+                For Each Name As String In Names
+                    Using SqlCmd As New SqlCommand(Login_Select, SqlConn)
+                        SqlCmd.Parameters.AddWithValue("@user", Name.ToUpper)
+                        Dim DRead As SqlDataReader = SqlCmd.ExecuteReader
+                        If DRead.Read Then
+                            Login_Fill(DRead, UserDetail, Name)
+                            Exit For
+                        End If
+                        DRead.Close()
+                    End Using
+                Next
             End Using
         Catch ex As Exception
             UserDetail.Login = False
