@@ -282,11 +282,11 @@ Friend Module Rows1
     End Function
 
     ''' <summary>A shift of Duration 5-minute blocks; returns its RecordNo.</summary>
-    Public Function AddShift(F As ServiceFixture, carer As String, client As String, day As String, start As String, duration As Integer, Optional setting As String = Nothing) As Integer
+    Public Function AddShift(F As ServiceFixture, carer As String, client As String, day As String, start As String, duration As Integer, Optional setting As String = Nothing, Optional activity As String = Service) As Integer
         Dim d = Date.ParseExact(day, "yyyy/MM/dd", CultureInfo.InvariantCulture), t = TimeSpan.Parse(start)
         Return CInt(F.Sql("INSERT INTO Roster ([Client Code], [Carer Code], [Service Type], [Service Description], Program, [Date], [Start Time], Duration, BlockNo, YearNo, MonthNo, DayNo, [Type], [Status], ServiceSetting) " &
             "VALUES (@p0, @p1, @p2, 'Care', @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, 2, 1, @p11); SELECT @@IDENTITY",
-            client, carer, Service, Program, day, start, duration, CInt(t.TotalMinutes / 5), d.Year, d.Month, d.Day, setting))
+            client, carer, activity, Program, day, start, duration, CInt(t.TotalMinutes / 5), d.Year, d.Month, d.Day, setting))
     End Function
 
     ''' <summary>The "User$token$" of a sign-in's answer.</summary>

@@ -7,14 +7,6 @@ Friend Module Data2
         f.Sql("INSERT INTO Recipients (UniqueID, AccountNo, FirstName, [Surname/Organisation], Active) VALUES (@p0, @p1, 'Ann', 'Lee', 1)", personId, accountNo)
     End Sub
 
-    ''' <summary>A shift of the worker today; returns its RecordNo.</summary>
-    Public Function Shift(f As ServiceFixture, carer As String, client As String, service As String, start As String, duration As Integer) As Integer
-        Dim d = Date.Today
-        Return CInt(f.Sql("INSERT INTO Roster ([Client Code], [Carer Code], [Service Type], Program, [Date], [Start Time], Duration, BlockNo, YearNo, MonthNo, DayNo, [Type], [Status]) " &
-            "VALUES (@p0, @p1, @p2, 'CARE PROGRAM', @p3, @p4, @p5, @p6, @p7, @p8, @p9, 2, 1); SELECT @@IDENTITY",
-            client, carer, service, Today, start, duration, TimeSpan.Parse(start).TotalMinutes \ 5, d.Year, d.Month, d.Day))
-    End Function
-
     ''' <summary>
     ''' One argument by its exact name: VB gives anonymous types of one name in any case the same
     ''' spelling, and the service matches names case by case (PersonId, PersonID).
@@ -53,7 +45,7 @@ Public Class JobTests2
         F.Sql("INSERT INTO NamesAndAddresses (PersonID, Address1, Address2, Suburb, Postcode, PrimaryAddress) VALUES ('P13', '1 Main St', '', 'Town', '2000', 1)")
         F.Sql("INSERT INTO PhoneFaxOther (PersonID, [Type], Detail, PrimaryPhone) VALUES ('P13', '<HOME>', '555 013', 1)")
         F.Sql("INSERT INTO ItemTypes (Title, BillText) VALUES ('J13 CARE', 'Personal care')")
-        Dim rec = Shift(F, "J13", "J13 CLIENT", "J13 CARE", "09:30", 6)
+        Dim rec = AddShift(F, "J13", "J13 CLIENT", Today, "09:30", 6, activity:="J13 CARE")
 
         Assert.Contains("J13 CLIENT", Texts(F.Call("getRecipients", New With {.Fontra = t & "x", .client = True})))
         Dim mine = Rows(F.Call("getStaff_Recipient_Detail", New With {.AccountNo = t & "J13", .MobileFutureLimit = "15"})).Single()
@@ -79,7 +71,7 @@ Public Class JobTests2
     Public Sub Job14_Notes()
         Dim t = F.SignIn("j14")
         Client(F, "J14 CLIENT", "P14")
-        Dim rec = Shift(F, "J14", "J14 CLIENT", "J14 CARE", "10:00", 12)
+        Dim rec = AddShift(F, "J14", "J14 CLIENT", Today, "10:00", 12, activity:="J14 CARE")
 
         Assert.True(F.Call("Set_client_Note", New With {.Recordno = t & rec, .Note = "Left door open"}))
         Assert.Equal("Left door open", F.Sql("SELECT Notes FROM Roster WHERE RecordNo = @p0", rec))
@@ -100,7 +92,7 @@ Public Class JobTests2
     <Fact>
     Public Sub Job15_Tasks()
         Dim t = F.SignIn("j15")
-        Dim rec = Shift(F, "J15", "J15 CLIENT", "J15 CARE", "11:00", 6)
+        Dim rec = AddShift(F, "J15", "J15 CLIENT", Today, "11:00", 6, activity:="J15 CARE")
         Dim task = F.Sql("INSERT INTO DataDomains (Domain, Description) VALUES ('TASK', 'J15 water plants'); SELECT @@IDENTITY")
         F.Sql("INSERT INTO Roster_TaskList (RosterID, TaskID, TaskComplete) VALUES (@p0, @p1, 1)", rec, CInt(task))
 
@@ -133,7 +125,7 @@ Public Class JobTests2
     Public Sub Job17_GoalsAndStrategies()
         Dim t = F.SignIn("j17")
         Client(F, "J17 CLIENT", "P17")
-        Shift(F, "J17", "J17 CLIENT", "J17 CARE", "12:00", 6)
+        AddShift(F, "J17", "J17 CLIENT", Today, "12:00", 6, activity:="J17 CARE")
         Dim plan = F.Sql("INSERT INTO Documents (PersonID, Title, Created, DocumentGroup, DeletedRecord) VALUES ('P17', 'J17 plan', getDate(), 'CAREPLAN', 0); SELECT @@IDENTITY")
         Dim planGoal = F.Sql("INSERT INTO HumanResources (PersonID, [Type], User1) VALUES (@p0, 'CAREPLANGOALS', 'Walk daily'); SELECT @@IDENTITY", CStr(CInt(plan)))
         F.Sql("INSERT INTO HumanResources (PersonID, [Group], Notes, User1) VALUES (@p0, 'PLANSTRATEGY', 'Walk with carer', 'WALKING')", CStr(CInt(planGoal)))
@@ -205,7 +197,7 @@ Public Class JobTests2
     Public Sub Job20_Travel()
         Dim t = F.SignIn("j20")
         F.Sql("UPDATE Staff SET KMAgainstTravelOnly = 1, DefaultNCTravelWithinProgram = 'J20 PROGRAM', DefaultNCTravelWithinActivity = 'J20 KM', DefaultNCTravelWithinPayType = 'J20 KM PAY' WHERE AccountNo = 'J20'")
-        Dim rec = Shift(F, "J20", "J20 CLIENT", "J20 CARE", "09:30", 6)
+        Dim rec = AddShift(F, "J20", "J20 CLIENT", Today, "09:30", 6, activity:="J20 CARE")
 
         Dim travel = F.Call("Add_Travel_Roster", New With {.RecordNo = t & rec, .distance = "12", .Travel_Type = "TRAVEL WITHIN", .Charge_Type = "Non-Chargeable",
             .StartKm = "100", .EndKM = "112", .Notes = "J20 to the shops", .OwnVehicle = True, .Mobile_Device = "Phone"})
@@ -273,7 +265,7 @@ Public Class JobTests2
     Public Sub Job23_LeaveAvailabilityHours()
         Dim t = F.SignIn("j23")
         F.Sql("UPDATE Staff SET UniqueID = 'S23' WHERE AccountNo = 'J23'")
-        Dim rec = Shift(F, "J23", "J23 CLIENT", "J23 CARE", "09:00", 18)
+        Dim rec = AddShift(F, "J23", "J23 CLIENT", Today, "09:00", 18, activity:="J23 CARE")
         F.Sql("UPDATE Roster SET KM = 12 WHERE RecordNo = @p0", rec)
 
         Dim leave = F.Call("Add_LeaveEntry", New With {.StaffCode = t & "J23", .Leave_Type = "ANNUAL", .Start_Date = "2027/01/04", .End_Date = "2027/01/08", .Note = "J23 holiday", .Address1 = "Beach"})

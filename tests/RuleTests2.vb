@@ -53,7 +53,7 @@ Public Class RuleTests2
     <Fact>
     Public Sub Rules_RejectedToken()
         Dim t = F.SignIn("r2token")
-        Dim rec = Shift(F, "R2TOKEN", "R2 CLIENT", "R2 CARE", "09:00", 6)
+        Dim rec = AddShift(F, "R2TOKEN", "R2 CLIENT", Today, "09:00", 6, activity:="R2 CARE")
         ' The database matches the token regardless of case, the service then compares it exactly.
         Assert.Equal("False", F.Call("Add_Travel_Roster", New With {.RecordNo = t.ToUpper() & rec, .distance = "5", .Travel_Type = "TRAVEL WITHIN",
             .Charge_Type = "Non-Chargeable", .StartKm = "0", .EndKM = "5", .Notes = "", .OwnVehicle = True, .Mobile_Device = "Phone"}))
