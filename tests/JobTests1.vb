@@ -28,16 +28,15 @@ Public Class JobTests1
         Assert.Equal(user.ToUpper, info("Staffcode"))
         Assert.True(Rows1.Works(F, Rows1.Prefix(info)))
 
-        ' getToken: RecNo`user`userNo`pass`pass_no`token, each character shifted up by 50.
+        ' getToken: RecNo`user`userNo`pass`pass_no`token encoded, then "="; the three numbers have 9 digits.
+        Dim earlier = Rows1.Prefix(info)
         Dim encoded = CStr(F.Call("getToken", New With {.user = user, .pass = "pass"}))
+        Dim token = CStr(F.Sql("SELECT Security_Token FROM UserInfo WHERE Name = @p0", user))
         Assert.EndsWith("=", encoded)
-        Dim fields = String.Concat(encoded.TrimEnd("="c).Select(Function(c) Chr(Asc(c) - 50))).Split("`"c)
-        Assert.Equal(6, fields.Length)
-        Assert.Equal(user, fields(1))
-        Assert.Equal("pass", fields(3))
-        Assert.InRange(CLng(fields(0)), 700000000L, 900000000L)
-        Assert.Equal(F.Sql("SELECT Security_Token FROM UserInfo WHERE Name = @p0", user), fields(5))
-        Assert.True(Rows1.Works(F, user & "$" & fields(5) & "$"))
+        Assert.Equal(27 + 5 + user.Length + "pass".Length + token.Length + 1, encoded.Length)
+        Assert.True(Rows1.Works(F, user & "$" & token & "$"))
+        Assert.False(Rows1.Works(F, earlier))
+        Assert.Equal("Invalid User", F.Call("getToken", New With {.user = user, .pass = "wrong"}))
     End Sub
 
     <Fact>

@@ -37,14 +37,21 @@ Public Class ServiceFixture
         Host.BeginOutputReadLine()
         Host.BeginErrorReadLine()
 
+        ' Until the deadline, a failed call (no answer yet, or nginx's 502 before fastcgi listens) is waited out;
+        ' a fixture that fails stops what it started, since xunit calls no Dispose then.
         Dim until = DateTime.Now.AddMinutes(8)
         Do
-            If Host.HasExited Then Throw New Exception("start.sh ended: " & Output.ToString)
-            If DateTime.Now > until Then Throw New Exception("The service did not start: " & Output.ToString)
+            Dim failure As String = Nothing
+            If Host.HasExited Then failure = "start.sh ended: "
+            If DateTime.Now > until Then failure = "The service did not start: "
+            If failure IsNot Nothing Then
+                Dispose()
+                Throw New Exception(failure & Output.ToString)
+            End If
             Threading.Thread.Sleep(1000)
             Try
                 If CStr([Call]("Web_service_VersionNo", New Dictionary(Of String, Object))) <> "" Then Exit Do
-            Catch ex As WebException
+            Catch ex As Exception
             End Try
         Loop
     End Sub
