@@ -195,8 +195,8 @@ Partial Public Class DAL_Roster
                         dbUpdateCmd.Parameters.AddWithValue("@EndTime", temp_EndTime)
                         dbUpdateCmd.Parameters.AddWithValue("@WorkDuration", DateDiff(DateInterval.Minute, Convert.ToDateTime(temp_StartTime), Convert.ToDateTime(temp_EndTime)) / 60)
 
-                        startDate = String.Format("{0:dd/MM/yyyy}", dbReader.Item("startTime"))
-                        endDate = String.Format("{0:dd/MM/yyyy}", dbReader.Item("endTime"))
+                        startDate = String.Format("{0:yyyy/MM/dd}", dbReader.Item("startTime"))
+                        endDate = String.Format("{0:yyyy/MM/dd}", dbReader.Item("endTime"))
                         If dbReader.IsClosed = False Then
                             dbReader.Close()
                         End If

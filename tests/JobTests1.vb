@@ -204,6 +204,13 @@ Public Class JobTests1
         Assert.Equal("JOB COMPLETED", status(b))
         Assert.Equal(at("14:30"), logged("LODateTime", b))
         Assert.Equal(1.5, CDbl(logged("WorkDuration", b)), 3)
+        ' Accepted times on a started shift dated after the 12th of its month.
+        Dim late = New Date(Date.Today.Year, Date.Today.Month, 18).ToString("yyyy/MM/dd", CultureInfo.InvariantCulture)
+        Dim c = Rows1.AddShift(F, staff, client, late, "16:00", 12)
+        Assert.True(F.Call("StartJob", New With {.Recordno = tok & c, .cancel = False, .timeStamp = late & " 16:01", .Latitude = "-33.8", .Longitude = "151.2", .Location = "Home"}))
+        Assert.True(F.Call("AcceptTimes", New With {.Recordno = tok & c, .Time_String = "16:00,17:15"}))
+        Assert.Equal(Date.ParseExact(late & " 17:15", "yyyy/MM/dd HH:mm", CultureInfo.InvariantCulture), logged("LODateTime", c))
+        Assert.Equal(1.0, CDbl(logged("WorkDuration", c)), 3)
 
         ' A sleepover: 22:00 to midnight, then the next day's 00:00 shift up to the time given. (Dictionaries
         ' where VB would give an anonymous type the spelling of an earlier one differing only in case.)

@@ -173,6 +173,11 @@ Public Class JobTests2
         Assert.Equal("J18 care plan", F.GetPage("/WebDocs/j18.txt"))
         Assert.Equal("True", F.Call("Remove_Web_Document", New With {.PersonID = t & "P18", .Extension = ".txt", .FileName = "j18.txt"}))
         Assert.False(File.Exists(Path.Combine(F.Root, "src", "WebDocs", "j18.txt")))
+        ' A file over 2 MB goes up and comes back over JSON.
+        Dim big(2 * 1024 * 1024 + 99) As Byte
+        Call New Random(18).NextBytes(big)
+        Assert.Equal("j18.bin", F.Call("UploadFile", New With {.buff = big, .fileName = "j18.bin", .RecipientDocFolder = folder, .AccountNo = t & "J18 CLIENT"}))
+        Assert.Equal(Convert.ToBase64String(big), F.Call("DownloadFile", New With {.fileName = "j18.bin", .RecipientDocFolder = folder}))
     End Sub
 
     <Fact>
