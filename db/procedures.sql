@@ -1,7 +1,7 @@
 -- Stored procedures and dbo functions that the service calls.
 Create Function [dbo].[Split]( @InputString                  VARCHAR(8000), @Delimiter                    VARCHAR(50))  RETURNS @Items TABLE (  Item   VARCHAR(8000)) AS BEGIN  If @Delimiter = ' '  BEGIN      SET @Delimiter = ','       SET @InputString = REPLACE(@InputString, ' ', @Delimiter)  End       If (@Delimiter Is NULL Or @Delimiter = '')      SET @Delimiter = ','       Declare @Item           VARCHAR(8000)  Declare @ItemList       VARCHAR(8000)  Declare @DelimIndex     INT  Set @ItemList = @InputString  Set @DelimIndex = CHARINDEX(@Delimiter, @ItemList, 0)  While (@DelimIndex != 0)  BEGIN       Set @Item = SUBSTRING(@ItemList, 0, @DelimIndex)       INSERT INTO @Items VALUES (@Item)                   Set @ItemList = SUBSTRING(@ItemList, @DelimIndex+1, LEN(@ItemList)-@DelimIndex)       Set @DelimIndex = CHARINDEX(@Delimiter, @ItemList, 0)  End  If @Item Is Not NULL  BEGIN       Set @Item = @ItemList       INSERT INTO @Items VALUES (@Item)  End   Else INSERT INTO @Items VALUES (@InputString)    Return    End
 GO
-Create Function [dbo].[RTF2Text](@Rtf NVARCHAR(MAX)) RETURNS NVARCHAR(MAX) AS BEGIN  Declare @Out NVARCHAR(MAX)  Declare @i INT  Declare @Len INT  Declare @c NCHAR(1)  Declare @Word VARCHAR(50)  Declare @Skip INT  Declare @Depth INT  If LEFT(ISNULL(@Rtf, ''), 2) <> '{\' Return @Rtf  Set @Out = ''  Set @i = 1  Set @Len = LEN(@Rtf)  Set @Skip = 0  Set @Depth = 0  While @i <= @Len  BEGIN  Set @c = SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1   If @c = '{'  BEGIN  Set @Depth = @Depth + 1  If @Skip = 0 And (SUBSTRING(@Rtf, @i, 2) = '\*' Or SUBSTRING(@Rtf, @i, 8) = '\fonttbl' Or SUBSTRING(@Rtf, @i, 9) = '\colortbl' Or SUBSTRING(@Rtf, @i, 11) = '\stylesheet') Set @Skip = @Depth  End   Else If @c = '}'  BEGIN  If @Skip = @Depth Set @Skip = 0  Set @Depth = @Depth - 1  End   Else If @c = '\' And CHARINDEX(SUBSTRING(@Rtf, @i, 1), '\{}') > 0  BEGIN  If @Skip = 0 Set @Out = @Out + SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1  End   Else If @c = '\'  BEGIN  Set @Word = ''    While @i <= @Len And CHARINDEX(SUBSTRING(@Rtf, @i, 1), 'abcdefghijklmnopqrstuvwxyz') > 0  BEGIN  Set @Word = @Word + SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1  End    While @i <= @Len And CHARINDEX(SUBSTRING(@Rtf, @i, 1), '-0123456789') > 0  Set @i = @i + 1    If SUBSTRING(@Rtf, @i, 1) = ' ' Set @i = @i + 1    If @Skip = 0 And @Word In ('par', 'line') Set @Out = @Out + CHAR(13) + CHAR(10)  End   Else If @Skip = 0 And @c Not In (CHAR(13), CHAR(10)) Set @Out = @Out + @c  End  Return LTRIM(RTRIM(@Out)) End
+Create Function [dbo].[RTF2Text](@Rtf NVARCHAR(MAX)) RETURNS NVARCHAR(MAX) AS BEGIN  Declare @Out NVARCHAR(MAX)  Declare @i INT  Declare @Len INT  Declare @c NCHAR(1)  Declare @Word VARCHAR(50)  Declare @Skip INT  Declare @Depth INT  If LEFT(ISNULL(@Rtf, ''), 2) <> '{\' Return @Rtf  Set @Out = ''  Set @i = 1  Set @Len = LEN(@Rtf)  Set @Skip = 0  Set @Depth = 0  While @i <= @Len  BEGIN  Set @c = SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1   If @c = '{'  BEGIN  Set @Depth = @Depth + 1  If @Skip = 0 And (SUBSTRING(@Rtf, @i, 2) = '\*' Or SUBSTRING(@Rtf, @i, 8) = '\fonttbl' Or SUBSTRING(@Rtf, @i, 9) = '\colortbl' Or SUBSTRING(@Rtf, @i, 11) = '\stylesheet') Set @Skip = @Depth  End   Else If @c = '}'  BEGIN  If @Skip = @Depth Set @Skip = 0  Set @Depth = @Depth - 1  End   Else If @c = '\' And CHARINDEX(SUBSTRING(@Rtf, @i, 1), '\{}') > 0  BEGIN  If @Skip = 0 Set @Out = @Out + SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1  End   Else If @c = '\' And SUBSTRING(@Rtf, @i, 1) = ''''  BEGIN  If @Skip = 0 Set @Out = @Out + CHAR((CHARINDEX(SUBSTRING(@Rtf, @i + 1, 1), '0123456789abcdef') - 1) * 16 + CHARINDEX(SUBSTRING(@Rtf, @i + 2, 1), '0123456789abcdef') - 1)  Set @i = @i + 3  End   Else If @c = '\'  BEGIN  Set @Word = ''    While @i <= @Len And CHARINDEX(SUBSTRING(@Rtf, @i, 1), 'abcdefghijklmnopqrstuvwxyz') > 0  BEGIN  Set @Word = @Word + SUBSTRING(@Rtf, @i, 1)  Set @i = @i + 1  End    While @i <= @Len And CHARINDEX(SUBSTRING(@Rtf, @i, 1), '-0123456789') > 0  Set @i = @i + 1    If SUBSTRING(@Rtf, @i, 1) = ' ' Set @i = @i + 1    If @Skip = 0 And @Word In ('par', 'line') Set @Out = @Out + CHAR(13) + CHAR(10)  If @Skip = 0 And @Word = 'tab' Set @Out = @Out + CHAR(9)  End   Else If @Skip = 0 And @c Not In (CHAR(13), CHAR(10)) Set @Out = @Out + @c  End  Return LTRIM(RTRIM(@Out)) End
 GO
 CREATE FUNCTION dbo.getCoordinator_Email (@Code varchar(50), @Type varchar(20)) RETURNS varchar(255)
 AS
@@ -121,15 +121,34 @@ CREATE PROCEDURE GetPlanGoalStrategies (@PersonID varchar(50))
 AS
 BEGIN
     -- Care plans are the recipient's CAREPLAN documents; goals (CAREPLANGOALS) hang on the plan's Doc_ID,
-    -- strategies (PLANSTRATEGY) on the goal's RecordNumber; a strategy's User1 is its activity.
-    SELECT d.Doc_ID as PlanNumber, d.Title as [Careplan Name], d.Doc_ID as QteHdrRecordNo, d.Created as DocStartDate,
-        g.RecordNumber as GoalId, g.User1 as Goal, s.RecordNumber as StrategyId, s.Notes as Strategy,
-        s.RecordNumber as ItemId, s.User1 as Activity
+    -- strategies (PLANSTRATEGY) on the goal's RecordNumber; a strategy's User1 lists its activities' codes,
+    -- separated by ",". One row per code, in the order of the list; ItemId is the Recnum of the activity of
+    -- that title, or the code where there is none.
+    DECLARE @Strategies TABLE (StrategyId int, Codes varchar(8000))
+    DECLARE @Items TABLE (Seq int IDENTITY(1,1), StrategyId int, Activity varchar(8000))
+    DECLARE @Id int, @Codes varchar(8000)
+    INSERT INTO @Strategies (StrategyId, Codes) SELECT s.RecordNumber, s.User1
     FROM Documents d
         INNER JOIN HumanResources g ON g.PersonID = convert(varchar, d.Doc_ID) AND g.[Type] = 'CAREPLANGOALS'
         INNER JOIN HumanResources s ON s.PersonID = convert(varchar, g.RecordNumber) AND s.[Group] = 'PLANSTRATEGY'
     WHERE d.PersonID = @PersonID AND d.DocumentGroup = 'CAREPLAN' AND isnull(d.DeletedRecord, 0) = 0
-    ORDER BY d.Doc_ID, g.RecordNumber, s.RecordNumber
+    SELECT @Id = MIN(StrategyId) FROM @Strategies
+    WHILE @Id IS NOT NULL
+    BEGIN
+        SELECT @Codes = Codes FROM @Strategies WHERE StrategyId = @Id
+        INSERT INTO @Items (StrategyId, Activity) SELECT @Id, Item FROM dbo.Split(@Codes, ',')
+        SELECT @Id = MIN(StrategyId) FROM @Strategies WHERE StrategyId > @Id
+    END
+    SELECT d.Doc_ID as PlanNumber, d.Title as [Careplan Name], d.Doc_ID as QteHdrRecordNo, d.Created as DocStartDate,
+        g.RecordNumber as GoalId, g.User1 as Goal, s.RecordNumber as StrategyId, s.Notes as Strategy,
+        isnull(convert(varchar, it.Recnum), i.Activity) as ItemId, i.Activity
+    FROM Documents d
+        INNER JOIN HumanResources g ON g.PersonID = convert(varchar, d.Doc_ID) AND g.[Type] = 'CAREPLANGOALS'
+        INNER JOIN HumanResources s ON s.PersonID = convert(varchar, g.RecordNumber) AND s.[Group] = 'PLANSTRATEGY'
+        INNER JOIN @Items i ON i.StrategyId = s.RecordNumber
+        LEFT JOIN ItemTypes it ON it.Title = i.Activity
+    WHERE d.PersonID = @PersonID AND d.DocumentGroup = 'CAREPLAN' AND isnull(d.DeletedRecord, 0) = 0
+    ORDER BY d.Doc_ID, g.RecordNumber, s.RecordNumber, i.Seq
 END
 GO
 CREATE PROCEDURE get_Recipient_Goals (@PersonID varchar(50))

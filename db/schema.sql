@@ -1,4 +1,4 @@
--- Tables, with the columns the service's SQL names, and the one Registration row.
+-- Tables, with the columns the service's SQL names, the one Registration row and the BOOKED user.
 CREATE TABLE Registration (
     SMTPServer varchar(100), SMTPUser varchar(100), SMTPPassword varchar(100),
     POP3Server varchar(100), POP3User varchar(100), POP3Password varchar(100),
@@ -41,6 +41,9 @@ CREATE TABLE UserInfo (
     EnableRosterAvailability bit, EnableEmailNotification bit,
     LeadTimeAddLeave int, LeadTimeAddAvailability int
 )
+GO
+-- The placeholder user of unassigned shifts ([Carer Code] 'BOOKED') that getBookingRoster joins; ended, so nobody signs in as it.
+INSERT INTO UserInfo (Name, Password, StaffCode, EndDate) VALUES ('BOOKED', '', 'BOOKED', '2000/01/01')
 GO
 CREATE TABLE Staff (
     UniqueID varchar(50), AccountNo varchar(50), StaffGroup varchar(50), stf_department varchar(50),

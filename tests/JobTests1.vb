@@ -140,10 +140,12 @@ Public Class JobTests1
         Assert.Equal("09:00", r3("Start_Time"))
         Assert.Equal("U" & client, r3("PersonId"))
         Assert.Equal("0", r3("Started"))
+        Assert.Equal("2", r3("TA_LOGINMODE"))
 
         Dim r4 = mine(F.Call("getRoster_Datewise", New With {.Client_code = tok & staff, .rosterDate = Rows1.Today, .client = False, .MobileFutureLimit = "30"}))
         Assert.Equal(client, r4("Client_code"))
         Assert.Equal(Rows1.Service, r4("ServiceType"))
+        Assert.Equal("2", r4("TA_LOGINMODE"))
         Dim r5 = mine(F.Call("get_Date_Rosters", New With {.Roster_Date = tok & Rows1.Today, .client = False}))
         Assert.Equal(client, r5("Client_code"))
 
@@ -163,14 +165,12 @@ Public Class JobTests1
         Dim user = Rows1.NewName("bk"), staff = user.ToUpper, branch = "B" & staff
         Dim tok = F.SignIn(user)
         F.Sql("UPDATE Staff SET stf_department = @p0 WHERE AccountNo = @p1", branch, staff)
-        If CInt(F.Sql("SELECT COUNT(*) FROM UserInfo WHERE StaffCode = 'BOOKED'")) = 0 Then
-            F.Sql("INSERT INTO UserInfo (Name, Password, StaffCode) VALUES ('booked', '', 'BOOKED')")
-        End If
         Dim client = Rows1.AddRecipient(F, branch)
         Dim shift = Rows1.AddShift(F, "BOOKED", client, Rows1.Today, "15:00", 6)
         Dim list = CType(F.Call("getBookingRosters", New With {.AccountNo = tok & staff, .username = user, .RecordNo = "0"}), Object())
         Assert.Equal(CStr(shift), list.Single()("RecordNo"))
         Assert.Equal(client, list.Single()("Client_code"))
+        Assert.Equal("2", list.Single()("TA_LOGINMODE"))
 
         Assert.True(F.Call("Accept_Booking", New With {.StaffCode = tok & staff, .RecordNo = CStr(shift)}))
         Assert.Equal(staff, F.Sql("SELECT [Carer Code] FROM Roster WHERE RecordNo = @p0", shift))
@@ -266,10 +266,10 @@ Friend Module Rows1
         Return Rnd.Next(10000000, 99999999)
     End Function
 
-    ''' <summary>The activity and program the shifts use, put in once.</summary>
+    ''' <summary>The activity (time and attendance mode 2) and program the shifts use, put in once.</summary>
     Public Sub Basics(F As ServiceFixture)
         If CInt(F.Sql("SELECT COUNT(*) FROM ItemTypes WHERE Title = @p0", Service)) > 0 Then Return
-        F.Sql("INSERT INTO ItemTypes (Title, ProcessClassification, RosterGroup) VALUES (@p0, 'OUTPUT', 'GROUPACTIVITY')", Service)
+        F.Sql("INSERT INTO ItemTypes (Title, ProcessClassification, RosterGroup, TA_LOGINMODE) VALUES (@p0, 'OUTPUT', 'GROUPACTIVITY', 2)", Service)
         F.Sql("INSERT INTO HumanResourceTypes (Name, [Group]) VALUES (@p0, 'PROGRAMS')", Program)
     End Sub
 

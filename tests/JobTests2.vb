@@ -87,6 +87,11 @@ Public Class JobTests2
             Assert.Equal("J14 CLIENT", note("Receipient_Code"))
             Assert.Equal("j14", note("Creator"))
         Next
+        ' An office note in RTF reads as plain text, with its escaped letters and its tab.
+        F.Sql("INSERT INTO History (PersonID, WhoCode, DetailDate, Creator, Detail, ExtraDetail1, PublishToApp) VALUES ('P14', 'J14 CLIENT', getDate(), 'office', @p0, 'OPNOTE', 1)",
+              "{\rtf1\ansi{\fonttbl{\f0 Arial;}}\f0 Ren\'e9e: caf\'e9 visit\tab done}")
+        Dim office = Rows(F.Call("getOP_Case_NoteSingle", New With {.StaffCode = t & "J14", .RecipientsCodes = "J14 CLIENT"})).Single(Function(n) n("Note_Type") = "OPNOTE")
+        Assert.Equal("Renée: café visit" & vbTab & "done", office("Detail"))
     End Sub
 
     <Fact>
@@ -128,7 +133,8 @@ Public Class JobTests2
         AddShift(F, "J17", "J17 CLIENT", Today, "12:00", 6, activity:="J17 CARE")
         Dim plan = F.Sql("INSERT INTO Documents (PersonID, Title, Created, DocumentGroup, DeletedRecord) VALUES ('P17', 'J17 plan', getDate(), 'CAREPLAN', 0); SELECT @@IDENTITY")
         Dim planGoal = F.Sql("INSERT INTO HumanResources (PersonID, [Type], User1) VALUES (@p0, 'CAREPLANGOALS', 'Walk daily'); SELECT @@IDENTITY", CStr(CInt(plan)))
-        F.Sql("INSERT INTO HumanResources (PersonID, [Group], Notes, User1) VALUES (@p0, 'PLANSTRATEGY', 'Walk with carer', 'WALKING')", CStr(CInt(planGoal)))
+        F.Sql("INSERT INTO HumanResources (PersonID, [Group], Notes, User1) VALUES (@p0, 'PLANSTRATEGY', 'Walk with carer', 'WALKING,J17 SWIM')", CStr(CInt(planGoal)))
+        Dim swim = F.Sql("INSERT INTO ItemTypes (Title) VALUES ('J17 SWIM'); SELECT @@IDENTITY")
         Dim goal = F.Sql("INSERT INTO HumanResources (PersonID, [Group], Name, User1, Notes) VALUES ('P17', 'RECIPIENTGOALS', 'J17 goal', 'Stay independent', 'Cooking'); SELECT @@IDENTITY")
         F.Sql("INSERT INTO HumanResources (PersonID, [Group], Notes, User1) VALUES (@p0, 'PLANSTRATEGY', 'J17 cook with support', 'MEALS')", CStr(CInt(goal)))
         F.Sql("INSERT INTO DataDomains (Domain, Description) VALUES ('GOALOFCARE', 'J17 comfort')")
@@ -137,7 +143,9 @@ Public Class JobTests2
         Assert.Equal("J17 plan", p("Careplan_Name"))
         Assert.Equal("Walk daily", p("Goals")(0)("GoalName"))
         Assert.Equal("Walk with carer", p("Goals")(0)("Strategies")(0)("StrategyName"))
-        Assert.Equal("WALKING", p("Goals")(0)("Strategies")(0)("Items")(0)("Activity"))
+        Dim items = p("Goals")(0)("Strategies")(0)("Items")
+        Assert.Equal({"WALKING", "J17 SWIM"}, Texts(items, "Activity"))
+        Assert.Equal({"WALKING", CStr(CInt(swim))}, Texts(items, "ItemId"))
         Assert.Contains("J17 comfort", Texts(F.Call("getShiftGoals", Arg("Fontra", t & "x")), "Description"))
         Dim byService = Rows(F.Call("get_Service_wise_Shift_goals", New With {.CarerCode = t & "J17", .MobileFutureLimit = "15"})).Single()
         Assert.Equal("J17 CLIENT", byService("AccountNo"))

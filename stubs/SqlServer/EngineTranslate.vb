@@ -323,8 +323,9 @@ Partial Public Class EngineSession
 
     ' ---- static kinds ----
 
+    ''' <summary>Of two kinds, the one of higher precedence in SQL Server's order of data types.</summary>
     Shared Function Wider(a As String, b As String) As String
-        Dim order = {"", "bit", "int", "bigint", "decimal", "float"}
+        Dim order = {"", "blob", "text", "bit", "int", "bigint", "decimal", "float", "time", "datetime"}
         Return If(Array.IndexOf(order, a) >= Array.IndexOf(order, b), a, b)
     End Function
 
@@ -385,14 +386,15 @@ Partial Public Class EngineSession
             Case TypeOf e Is ConvertCall : Return KindOf(TypeText(DirectCast(e, ConvertCall).DataType))
             Case TypeOf e Is CastCall : Return KindOf(TypeText(DirectCast(e, CastCall).DataType))
             Case TypeOf e Is CaseExpression
+                ' As SQL Server: the type of highest precedence among all the results, ELSE included.
                 Dim c = DirectCast(e, CaseExpression)
-                Dim k = ""
+                Dim k = Kind(c.ElseExpression)
                 If TypeOf c Is SearchedCaseExpression Then
-                    For Each w In DirectCast(c, SearchedCaseExpression).WhenClauses : k = If(k = "", Kind(w.ThenExpression), k) : Next
+                    For Each w In DirectCast(c, SearchedCaseExpression).WhenClauses : k = Wider(k, Kind(w.ThenExpression)) : Next
                 Else
-                    For Each w In DirectCast(c, SimpleCaseExpression).WhenClauses : k = If(k = "", Kind(w.ThenExpression), k) : Next
+                    For Each w In DirectCast(c, SimpleCaseExpression).WhenClauses : k = Wider(k, Kind(w.ThenExpression)) : Next
                 End If
-                Return If(k = "", Kind(c.ElseExpression), k)
+                Return k
             Case TypeOf e Is CoalesceExpression : Return Kind(DirectCast(e, CoalesceExpression).Expressions(0))
             Case TypeOf e Is NullIfExpression : Return Kind(DirectCast(e, NullIfExpression).FirstExpression)
             Case TypeOf e Is IIfCall : Return Kind(DirectCast(e, IIfCall).ThenExpression)
