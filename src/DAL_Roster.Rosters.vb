@@ -136,19 +136,7 @@ Partial Public Class DAL_Roster
         If Not IO.Directory.Exists(ServicePath) Then
             IO.Directory.CreateDirectory(ServicePath)
         End If
-        Return Folder_File(ServicePath, FileName)
-    End Function
-
-    ''' <summary>
-    ''' A file in a folder (folders from the database may be written with backslashes); the name
-    ''' alone is kept, so it can't reach outside the folder.
-    ''' </summary>
-    Private Function Folder_File(ByVal Folder As String, ByVal FileName As String) As String
-        Return NullToStr(Folder).TrimEnd("\"c, "/"c) & "\" & Bare_FileName(FileName)
-    End Function
-
-    Private Function Bare_FileName(ByVal FileName As String) As String
-        Return IO.Path.GetFileName(NullToStr(FileName).Replace("\", "/"))
+        Return ServicePath & "\" & FileName
     End Function
 
     ''' <summary>
@@ -169,10 +157,10 @@ Partial Public Class DAL_Roster
                     SharedDocumentPath = NullToStr(cmd.ExecuteScalar())
                 End Using
             End Using
-            filePath = Folder_File(If(SharedDocumentPath <> "", SharedDocumentPath, DocPath), FileName)
-            If Bare_FileName(FileName) <> "" AndAlso IO.File.Exists(filePath) Then
+            filePath = If(SharedDocumentPath <> "", SharedDocumentPath, DocPath) & "\" & FileName
+            If IO.File.Exists(filePath) Then
                 IO.File.Copy(filePath, WebDocs_Path(FileName), True)
-                Return "/WebDocs/" & Bare_FileName(FileName)
+                Return "/WebDocs/" & FileName
             End If
         Catch ex As Exception
             gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Copy_Web_Document", filePath & vbNewLine & ex.ToString)
@@ -190,7 +178,7 @@ Partial Public Class DAL_Roster
         End If
         Try
             Dim toRemove As String = WebDocs_Path(FileName)
-            If Bare_FileName(FileName) <> "" AndAlso IO.File.Exists(toRemove) Then
+            If IO.File.Exists(toRemove) Then
                 IO.File.Delete(toRemove)
                 Return "True"
             End If
@@ -212,25 +200,21 @@ Partial Public Class DAL_Roster
         End If
         Dim filePath As String = ""
         Try
-            Dim savedName As String = Bare_FileName(fileName)
-            If savedName = "" OrElse buff Is Nothing OrElse NullToStr(RecipientDocFolder) = "" Then
-                Return ""
-            End If
             If Not IO.Directory.Exists(RecipientDocFolder) Then
                 IO.Directory.CreateDirectory(RecipientDocFolder)
             End If
-            filePath = Folder_File(RecipientDocFolder, savedName)
+            filePath = RecipientDocFolder & "\" & fileName
             IO.File.WriteAllBytes(filePath, buff)
             Using conn As SqlConnection = GetConnection()
                 Using cmd As New SqlCommand("insert into Documents (PersonID,Title,Created,Modified,FileName,OriginalLocation,DocumentType,DeletedRecord,PublishToApp) " &
                                             "select top 1 UniqueID,@FileName,getDate(),getDate(),@FileName,@Folder,@DocumentType,0,1 from Recipients where AccountNo=@AccountNo", conn)
-                    cmd.Parameters.AddWithValue("@FileName", savedName)
+                    cmd.Parameters.AddWithValue("@FileName", fileName)
                     cmd.Parameters.AddWithValue("@Folder", RecipientDocFolder)
-                    cmd.Parameters.AddWithValue("@DocumentType", IO.Path.GetExtension(savedName))
+                    cmd.Parameters.AddWithValue("@DocumentType", IO.Path.GetExtension(fileName))
                     cmd.Parameters.AddWithValue("@AccountNo", obj.Parameter_Value)
                     conn.Open()
                     If cmd.ExecuteNonQuery() > 0 Then
-                        Return savedName
+                        Return fileName
                     End If
                 End Using
             End Using
@@ -246,8 +230,8 @@ Partial Public Class DAL_Roster
     Public Function DownloadFile(ByVal fileName As String, ByVal RecipientDocFolder As String) As String
         Dim filePath As String = ""
         Try
-            filePath = Folder_File(RecipientDocFolder, fileName)
-            If Bare_FileName(fileName) <> "" AndAlso IO.File.Exists(filePath) Then
+            filePath = RecipientDocFolder & "\" & fileName
+            If IO.File.Exists(filePath) Then
                 Return Convert.ToBase64String(IO.File.ReadAllBytes(filePath))
             End If
         Catch ex As Exception

@@ -93,7 +93,6 @@ Partial Public Class DAL_Roster
         Dim token As Security_Token = Check_Security_Token(AccountNo)
         If Not Authenticate_Security_Token(token.User, token.p) Then Return False
         If Not Signature_Matches(Signature, "select Signature from Recipients where AccountNo=@v", token.Parameter_Value) Then Return False
-        Directory.CreateDirectory(HttpContext.Current.Server.MapPath("~/WebDocs"))
         Return Save_Roster_Signature(Signature, RecordNo)
     End Function
 

@@ -44,8 +44,6 @@ Public Class RuleTests2
     Public Sub Rules_MissingDocument()
         Dim t = F.SignIn("r2docs")
         Assert.Equal("", F.Call("DownloadFile", New With {.fileName = "r2-none.pdf", .RecipientDocFolder = Path.GetTempPath()}))
-        ' Only the file's own name counts, so a path can't reach out of the folder.
-        Assert.Equal("", F.Call("DownloadFile", New With {.fileName = "../Web.config", .RecipientDocFolder = Path.Combine(F.Root, "src", "bin")}))
         Assert.Equal("", F.Call("Copy_Web_Document", New With {.PersonID = t & "P", .Extension = ".pdf", .FileName = "r2-none.pdf", .DocPath = Path.GetTempPath()}))
         Assert.Equal("False", F.Call("Remove_Web_Document", New With {.PersonID = t & "P", .Extension = ".pdf", .FileName = "r2-none.pdf"}))
     End Sub

@@ -9,7 +9,6 @@ Public Class SqlParam
     Public Value As Object
     ''' <summary>The T-SQL type as declared by the client, e.g. "nvarchar(4000)", "int", "datetime".</summary>
     Public TypeName As String
-    Public IsOutput As Boolean
 End Class
 
 ''' <summary>How a result column goes over the wire.</summary>

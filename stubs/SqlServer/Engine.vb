@@ -2,7 +2,7 @@
 ' connection; it parses T-SQL with ScriptDom, runs control flow (DECLARE/SET/IF/WHILE/EXEC ...)
 ' itself, and hands each query to SQLite in the translation of EngineTranslate.vb. Procedures and
 ' functions are kept as text in the table __modules of the SQLite file. Sessions on the same file
-' take turns: one request (or one open transaction) at a time.
+' take turns: one request at a time.
 Imports System.Threading
 Imports Microsoft.Data.Sqlite
 Imports Microsoft.SqlServer.TransactSql.ScriptDom
@@ -25,8 +25,6 @@ Partial Public Class EngineSession
     Shared ReadOnly Parsed As New Dictionary(Of String, TSqlStatement)
     ReadOnly gate As SemaphoreSlim
     ReadOnly conn As SqliteConnection
-    Dim holding As Boolean
-    Dim tranCount As Integer
     Dim lastIdentity As Object = DBNull.Value
     Dim rowCount As Long
     Dim noCount As Boolean
@@ -103,21 +101,8 @@ Partial Public Class EngineSession
                    End Sub)
     End Function
 
-    Public Sub BeginTransaction()
-        Run(Sub() BeginTran())
-    End Sub
-
-    Public Sub Commit()
-        Run(Sub() CommitTran())
-    End Sub
-
-    Public Sub Rollback()
-        Run(Sub() RollbackTran())
-    End Sub
-
     Public Sub Reset()
         Run(Sub()
-                If tranCount > 0 Then RollbackTran()
                 noCount = False
                 lastIdentity = DBNull.Value
             End Sub)
@@ -131,30 +116,10 @@ Partial Public Class EngineSession
         End Try
     End Sub
 
-    Sub BeginTran()
-        If tranCount = 0 Then Exec0("BEGIN")
-        tranCount += 1
-    End Sub
-
-    Sub CommitTran()
-        If tranCount = 0 Then Throw New SqlError("The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.")
-        tranCount -= 1
-        If tranCount = 0 Then Exec0("COMMIT")
-    End Sub
-
-    Sub RollbackTran()
-        If tranCount = 0 Then Throw New SqlError("The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.")
-        tranCount = 0
-        Exec0("ROLLBACK")
-    End Sub
-
-    ''' <summary>Runs one request under the shared lock (kept while a transaction is open).</summary>
+    ''' <summary>Runs one request under the shared lock.</summary>
     Function Run(body As Action) As List(Of ResultItem)
-        If Not holding Then
-            If Not gate.Wait(TimeSpan.FromSeconds(30)) Then
-                Return New List(Of ResultItem) From {New ResultItem With {.ErrorMessage = "Lock request time out period exceeded.", .ErrorNumber = 1222}}
-            End If
-            holding = True
+        If Not gate.Wait(TimeSpan.FromSeconds(30)) Then
+            Return New List(Of ResultItem) From {New ResultItem With {.ErrorMessage = "Lock request time out period exceeded.", .ErrorNumber = 1222}}
         End If
         results = New List(Of ResultItem)
         catalog.Clear()
@@ -175,10 +140,7 @@ Partial Public Class EngineSession
                 End Try
             Next
             requestTemps.Clear()
-            If tranCount = 0 Then
-                holding = False
-                gate.Release()
-            End If
+            gate.Release()
         End Try
         Return results
     End Function
@@ -445,9 +407,6 @@ Partial Public Class EngineSession
                 If p.Options.HasFlag(SetOptions.NoCount) Then noCount = p.IsOn
             Case TypeOf s Is SetCommandStatement, TypeOf s Is SetTransactionIsolationLevelStatement, TypeOf s Is SetIdentityInsertStatement,
                  TypeOf s Is SetRowCountStatement, TypeOf s Is PrintStatement, TypeOf s Is CreateIndexStatement, TypeOf s Is UseStatement
-            Case TypeOf s Is BeginTransactionStatement : BeginTran()
-            Case TypeOf s Is CommitTransactionStatement : CommitTran()
-            Case TypeOf s Is RollbackTransactionStatement : RollbackTran()
             Case TypeOf s Is SelectStatement : SelectStmt(DirectCast(s, SelectStatement))
             Case TypeOf s Is InsertStatement
                 Dim table As String = Nothing
@@ -473,33 +432,11 @@ Partial Public Class EngineSession
                 Using cmd = Prepare(Function() DeleteSql(DirectCast(s, DeleteStatement).DeleteSpecification))
                     Changed(cmd.ExecuteNonQuery())
                 End Using
-            Case TypeOf s Is TruncateTableStatement
-                Exec0("DELETE FROM " & Q(TableName(DirectCast(s, TruncateTableStatement).TableName)))
             Case TypeOf s Is CreateTableStatement
                 Dim c = DirectCast(s, CreateTableStatement)
                 Dim name = TableName(c.SchemaObjectName)
                 If TableInfo(name).Count > 0 Then Throw New SqlError("There is already an object named '" & name & "' in the database.")
                 CreateTable(name, c.Definition, name.StartsWith("#"))
-            Case TypeOf s Is AlterTableAddTableElementStatement
-                Dim a = DirectCast(s, AlterTableAddTableElementStatement)
-                Dim name = TargetTable(New NamedTableReference With {.SchemaObject = a.SchemaObjectName})
-                For Each c In a.Definition.ColumnDefinitions
-                    If TableInfo(name).Any(Function(x) String.Equals(x(0), c.ColumnIdentifier.Value, StringComparison.OrdinalIgnoreCase)) Then
-                        Throw New SqlError("Column names in each table must be unique. Column name '" & c.ColumnIdentifier.Value & "' in table '" & name & "' is specified more than once.")
-                    End If
-                    Using cmd = Prepare(Function() "ALTER TABLE " & Q(name) & " ADD COLUMN " & ColumnSql(c))
-                        cmd.ExecuteNonQuery()
-                    End Using
-                    catalog.Clear()
-                    DateTrigger(name, c, False)
-                Next
-            Case TypeOf s Is DropTableStatement
-                Dim d = DirectCast(s, DropTableStatement)
-                For Each o In d.Objects
-                    If Not d.IsIfExists AndAlso TableInfo(o.BaseIdentifier.Value).Count = 0 Then Throw New SqlError("Cannot drop the table '" & o.BaseIdentifier.Value & "', because it does not exist or you do not have permission.")
-                    Exec0("DROP TABLE IF EXISTS " & Q(o.BaseIdentifier.Value))
-                Next
-                catalog.Clear()
             Case TypeOf s Is ProcedureStatementBody
                 Dim p = DirectCast(s, ProcedureStatementBody)
                 StoreModule(p.ProcedureReference.Name.BaseIdentifier.Value, "P", s, Not TypeOf s Is AlterProcedureStatement, Not TypeOf s Is CreateProcedureStatement)
@@ -507,15 +444,6 @@ Partial Public Class EngineSession
                 Dim f = DirectCast(s, FunctionStatementBody)
                 Dim t = If(TypeOf f.ReturnType Is ScalarFunctionReturnType, "FN", If(TypeOf f.ReturnType Is TableValuedFunctionReturnType, "TF", "IF"))
                 StoreModule(f.Name.BaseIdentifier.Value, t, s, Not TypeOf s Is AlterFunctionStatement, Not TypeOf s Is CreateFunctionStatement)
-            Case TypeOf s Is DropProcedureStatement, TypeOf s Is DropFunctionStatement
-                Dim d = DirectCast(s, DropObjectsStatement)
-                For Each o In d.Objects
-                    Using cmd = conn.CreateCommand()
-                        cmd.CommandText = "DELETE FROM __modules WHERE name = @n"
-                        cmd.Parameters.AddWithValue("@n", o.BaseIdentifier.Value)
-                        If cmd.ExecuteNonQuery() = 0 AndAlso Not d.IsIfExists Then Throw New SqlError("Cannot drop the object '" & o.BaseIdentifier.Value & "', because it does not exist or you do not have permission.")
-                    End Using
-                Next
             Case TypeOf s Is ExecuteStatement
                 ExecStmt(DirectCast(s, ExecuteStatement).ExecuteSpecification)
             Case Else
@@ -529,13 +457,7 @@ Partial Public Class EngineSession
     End Sub
 
     Sub ExecStmt(spec As ExecuteSpecification)
-        Dim pr = TryCast(spec.ExecutableEntity, ExecutableProcedureReference)
-        If pr Is Nothing Then
-            Dim sl = DirectCast(spec.ExecutableEntity, ExecutableStringList)
-            Dim sql = String.Concat(sl.Strings.Select(Function(x) ToText(EvalScalar(x))))
-            CallFrame(New Frame, Parse(sql))
-            Return
-        End If
+        Dim pr = DirectCast(spec.ExecutableEntity, ExecutableProcedureReference)
         Dim name = pr.ProcedureReference.ProcedureReference.Name.BaseIdentifier.Value
         Dim p = TryCast(ModuleDef(name, "P"), ProcedureStatementBody)
         If p Is Nothing Then Throw New SqlError("Could not find stored procedure '" & name & "'.")

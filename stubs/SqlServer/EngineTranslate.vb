@@ -122,7 +122,6 @@ Partial Public Class EngineSession
                 Select Case DirectCast(e, GlobalVariableExpression).Name.ToUpperInvariant()
                     Case "@@IDENTITY" : Return Param(lastIdentity)
                     Case "@@ROWCOUNT" : Return Param(rowCount)
-                    Case "@@TRANCOUNT" : Return Param(tranCount)
                     Case "@@ERROR", "@@SPID" : Return "0"
                     Case Else : Return "'stand-in'"
                 End Select
@@ -242,7 +241,7 @@ Partial Public Class EngineSession
     Shared ReadOnly Builtin As New HashSet(Of String)(
         ("isnull getdate sysdatetime current_timestamp getutcdate datediff dateadd year month day len left right substring " &
          "charindex replace round datalength count sum min max avg abs upper lower ltrim rtrim coalesce nullif floor ceiling " &
-         "rank row_number dense_rank newid object_id char ascii").Split(" "c))
+         "rank row_number dense_rank newid object_id char").Split(" "c))
 
     Shared Function PartName(p As ScalarExpression) As String
         If TypeOf p Is ColumnReferenceExpression Then Return DirectCast(p, ColumnReferenceExpression).MultiPartIdentifier.Identifiers(0).Value
@@ -439,13 +438,9 @@ Partial Public Class EngineSession
                 Return Q(name) & " AS " & Q(al)
             Case TypeOf t Is QualifiedJoin
                 Dim j = DirectCast(t, QualifiedJoin)
-                Dim kw = Select_(j.QualifiedJoinType)
+                Dim kw = If(j.QualifiedJoinType = QualifiedJoinType.LeftOuter, "LEFT JOIN", "JOIN")
                 Dim a = TableRef(j.FirstTableReference), b = TableRef(j.SecondTableReference)
                 Return a & " " & kw & " " & b & " ON " & Bool(j.SearchCondition)
-            Case TypeOf t Is UnqualifiedJoin
-                Dim j = DirectCast(t, UnqualifiedJoin)
-                If j.UnqualifiedJoinType <> UnqualifiedJoinType.CrossJoin Then Throw New SqlError("Unsupported join: " & j.UnqualifiedJoinType.ToString())
-                Return TableRef(j.FirstTableReference) & " CROSS JOIN " & TableRef(j.SecondTableReference)
             Case TypeOf t Is JoinParenthesisTableReference
                 Return "(" & TableRef(DirectCast(t, JoinParenthesisTableReference).Join) & ")"
             Case TypeOf t Is QueryDerivedTable
@@ -467,15 +462,6 @@ Partial Public Class EngineSession
         Throw New SqlError("Unsupported table source: " & t.GetType().Name)
     End Function
 
-    Shared Function Select_(k As QualifiedJoinType) As String
-        Select Case k
-            Case QualifiedJoinType.LeftOuter : Return "LEFT JOIN"
-            Case QualifiedJoinType.RightOuter : Return "RIGHT JOIN"
-            Case QualifiedJoinType.FullOuter : Return "FULL JOIN"
-            Case Else : Return "JOIN"
-        End Select
-    End Function
-
     ''' <summary>SQLite text of a query; sets lastCols to its output columns.</summary>
     Function Query(q As QueryExpression) As String
         Select Case True
@@ -491,8 +477,8 @@ Partial Public Class EngineSession
                 Dim cols = lastCols
                 Dim c = Member(b.SecondQueryExpression)
                 lastCols = cols
-                Dim op = If(b.BinaryQueryExpressionType = BinaryQueryExpressionType.Union, "UNION", If(b.BinaryQueryExpressionType = BinaryQueryExpressionType.Except, "EXCEPT", "INTERSECT"))
-                Dim s = a & " " & op & If(b.All, " ALL ", " ") & c
+                If b.BinaryQueryExpressionType <> BinaryQueryExpressionType.Union Then Throw New SqlError("Unsupported query: " & b.BinaryQueryExpressionType.ToString())
+                Dim s = a & " UNION" & If(b.All, " ALL ", " ") & c
                 If q.OrderByClause IsNot Nothing Then s &= " " & OrderBy(q.OrderByClause)
                 Return s
         End Select

@@ -128,7 +128,6 @@ Public Class TdsConnection
     Private Const PktReply As Byte = 4
     Private Const DoneMore As Integer = 1, DoneError As Integer = 2, DoneCount As Integer = &H10, DoneAttn As Integer = &H20
     Private Shared ReadOnly Collation As Byte() = {&H9, &H4, &HD0, &H0, &H34}
-    Private Shared _lastTran As Long
     Private Shared _lastSpid As Integer = 50
     Private ReadOnly _client As TcpClient
     Private ReadOnly _stream As NetworkStream
@@ -139,7 +138,6 @@ Public Class TdsConnection
     Private _engine As EngineSession
     Private _packetSize As Integer = 4096
     Private _tdsVersion As UInteger = &H74000004UI
-    Private _tranId As Long
     Public ReadOnly Finished As New ManualResetEventSlim()
 
     Shared Sub New()
@@ -170,7 +168,6 @@ Public Class TdsConnection
                 If (status And &H18) <> 0 AndAlso _engine IsNot Nothing Then
                     ' Connection pool reset: drop session state and acknowledge it.
                     _engine.Reset()
-                    _tranId = 0
                     EnvChange(18, New Byte() {}, New Byte() {})
                 End If
                 Select Case type
@@ -178,7 +175,6 @@ Public Class TdsConnection
                     Case &H10 : Login(data)
                     Case 1 : Batch(data)
                     Case 3 : Rpc(data)
-                    Case &HE : TransactionRequest(data)
                     Case 6 : Done(&HFD, DoneAttn, 0, 0)
                     Case Else : Throw New InvalidDataException("unsupported TDS message type " & type)
                 End Select
@@ -314,7 +310,7 @@ Public Class TdsConnection
             Dim ps As New List(Of SqlParam)
             While Not r.AtEnd AndAlso r.Data(r.Pos) < If(_tdsVersion >= &H72000000UI, &HFE, &H80)
                 Dim p As New SqlParam With {.Name = r.BStr()}
-                p.IsOutput = (r.U8() And 1) <> 0
+                r.U8() ' status flags
                 p.Value = ReadValue(r, p.TypeName)
                 ps.Add(p)
             End While
@@ -328,47 +324,9 @@ Public Class TdsConnection
                 items = Safely(Function() _engine.ExecuteProcedure(name, ps))
             End If
             WriteItems(items, &HFF, True)
-            _w.Write(CByte(&H79)) : _w.Write(0) ' RETURNSTATUS
-            Dim ordinal = 0
-            For Each p In ps
-                If p.IsOutput Then WriteReturnValue(ordinal, p)
-                ordinal += 1
-            Next
             Dim failed = items.Any(Function(i) i.ErrorMessage IsNot Nothing)
             Done(&HFE, If(r.AtEnd, 0, DoneMore) Or If(failed, DoneError, 0), 0, 0)
         Loop Until r.AtEnd
-    End Sub
-
-    Private Sub TransactionRequest(data As Byte())
-        Dim r As New TdsReader(data)
-        If _tdsVersion >= &H72000000UI Then r.SkipAllHeaders()
-        Dim req = r.U16()
-        Try
-            Select Case req
-                Case 5 ' TM_BEGIN_XACT
-                    _engine.BeginTransaction()
-                    BeganTransaction()
-                Case 7, 8 ' TM_COMMIT_XACT, TM_ROLLBACK_XACT
-                    r.BStr()
-                    Dim again = Not r.AtEnd AndAlso (r.U8() And 1) <> 0
-                    If req = 7 Then _engine.Commit() Else _engine.Rollback()
-                    EnvChange(If(req = 7, 9, 10), New Byte() {}, BitConverter.GetBytes(_tranId))
-                    _tranId = 0
-                    If again Then
-                        _engine.BeginTransaction()
-                        BeganTransaction()
-                    End If
-            End Select
-            Done(&HFD, 0, 0, 0)
-        Catch ex As Exception
-            WriteError(New ResultItem With {.ErrorMessage = ex.Message})
-            Done(&HFD, DoneError, 0, 0)
-        End Try
-    End Sub
-
-    Private Sub BeganTransaction()
-        _tranId = Interlocked.Increment(_lastTran)
-        EnvChange(8, BitConverter.GetBytes(_tranId), New Byte() {})
     End Sub
 
     ''' <summary>Runs an engine call; an exception becomes an error item.</summary>
@@ -648,18 +606,5 @@ Public Class TdsConnection
         _w.Write(CLng(b.Length))
         If b.Length > 0 Then _w.Write(b.Length) : _w.Write(b)
         _w.Write(0)
-    End Sub
-
-    ''' <summary>RETURNVALUE of an output parameter, typed by its value.</summary>
-    Private Sub WriteReturnValue(ordinal As Integer, p As SqlParam)
-        Dim v = p.Value
-        Dim kind = If(TypeOf v Is Integer, ColKind.Int, If(TypeOf v Is Long, ColKind.BigInt, If(TypeOf v Is Boolean, ColKind.Bit,
-            If(TypeOf v Is Double, ColKind.Float, If(TypeOf v Is Decimal, ColKind.Decimal, If(TypeOf v Is DateTime, ColKind.DateTime,
-            If(TypeOf v Is Byte(), ColKind.VarBinary, ColKind.NVarChar)))))))
-        Dim fmt = If(kind = ColKind.Decimal, (Decimal.GetBits(CDec(v))(3) >> 16) And &HFF, If(kind = ColKind.NVarChar AndAlso ToText(v).Length > 4000, -1, 0))
-        _w.Write(CByte(&HAC)) : _w.Write(CShort(ordinal)) : WriteBStr(If(p.Name, ""))
-        _w.Write(CByte(1)) : _w.Write(0) : _w.Write(CShort(1))
-        WriteTypeInfo(kind, fmt)
-        WriteValue(kind, fmt, v)
     End Sub
 End Class
