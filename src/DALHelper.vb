@@ -3,8 +3,8 @@ Imports System.Web
 
 Public Class DALHelper
     ''' <summary>
-    ''' Read once when DALHelper is first used and fails unless a "conStr" entry exists.
-    ''' setConnectionString never refreshes this copy.
+    ''' Read once when DALHelper is first used and fails unless a "conStr" entry exists;
+    ''' setConnectionString replaces it.
     ''' </summary>
     Public Shared ConnectionString As String = ConfigurationManager.ConnectionStrings("conStr").ToString
 
@@ -16,7 +16,7 @@ Public Class DALHelper
     End Sub
 
     Public Sub setConnectionString(EncriptedConnectionString)
-        ConfigurationManager.ConnectionStrings("conStr").ConnectionString = EncriptedConnectionString
+        ConnectionString = EncriptedConnectionString
     End Sub
 
     ''' <summary>

@@ -142,7 +142,7 @@ Partial Public Class DAL_Roster
         ' Several of them, such as Roster.TAMode, UserInfo.MobileFutureLimit and UserInfo.TMMode,
         ' are only added further down, so on a first run the create can fail and only succeed on a
         ' later call.
-        SqlStmt = " Create procedure getMonthRoster(@CarerCode varchar(Max),@username varchar(Max)) as begin    SELECT RecordNo,[carer code],[client code],servicesetting,[Date],Duration,Program,[Service Type], [Dayno],[Monthno],[YearNo],[blockNo],[Service Description],r.[notes],r.[type],KM ,r.billto as Debtor, isnull(itm.InfoOnly,0) as InfoOnly, isnull(itm.DisplayFeeInApp,0) as DisplayFeeInApp, isnull(itm.DisplayDebtorInApp,0) as DisplayDebtorInApp, isnull(re.ACCOUNTINGIDENTIFIER,'') as ACCOUNTINGIDENTIFIER, isnull(itm.ItemType,'') as ItemType, isnull(itm.minorgroup,'') as minorgroup  , isnull(ht.UserYesNo6,0) as MyOwnCarStatus, isnull(r.Disable_Shift_start_Alarm,0) as Disable_Shift_start_Alarm, isnull(r.Disable_Shift_End_Alarm,0) as Disable_Shift_End_Alarm , isnull(TA_MultiShift,0) as TA_MultiShift, ISNULL(lo.addressline1, '') + ' ' + ISNULL(lo.suburb, '') AS Address, CASE WHEN [start time] = '24:00' THEN '00:00' ELSE  replace([start time],'.',':') end as [start time], case when isnull(r.TA_EXCLUDEGEOLOCATION,'')='' then 0 else r.TA_EXCLUDEGEOLOCATION end as TA_EXCLUDEGEOLOCATION , case when isnull(itm.TA_EXCLUDEGEOLOCATION,'')='' then 0 else itm.TA_EXCLUDEGEOLOCATION end as TA_EXCLUDEGEOLOCATION2, CASE WHEN isnull(itm.appexclude1,'')='' then 0 else itm.appexclude1 end as appexclude1, CASE       WHEN ISNULL(itm.itemtype, '') <> '' THEN itm.itemtype      WHEN ISNULL(itm.billtext, '') <> '' THEN itm.billtext  ELSE itm.title END as MTAServiceType, (r.billqty * r.[unit bill rate]) +  CASE WHEN isnull(ht.GSTRate, 0) = 0 THEN 0  ELSE (r.billqty * r.[unit bill rate]) * (ht.GSTRate/100)  End as Fee, year(ez.lodatetime) as test, case when year(isnull(ez.DateTime, '1900')) = '1900' then 0 else 1 end as started, case when year(isnull(ez.lodatetime, '1900')) = '1900' then 0 else 1 end as completed, isnull(ez.datetime, 0 ) as started1, isnull(ez.lodatetime, 0 ) as completed1,  case        when isnull(r.TAMode,'')='' then               case                      when isnull(itm.TA_LOGINMODE,-1)=-1 then (select top 1 isnull(TMMode,0) from userinfo where name=@username and staffcode=@CarerCode)                     else itm.TA_LOGINMODE end       else r.TAMode  end  as TA_LOGINMODE2 , (SELECT top 1 Name  FROM HumanResources h with (nolock), Recipients rp with (nolock) WHERE  h.[Type] = 'RECIPTYPE' AND ISNULL(MobileAlert , 0) = 1    and h.PersonID=rp.UniqueID and rp.AccountNo=r.[Client Code]  ) AS [Group],  (SELECT  count(distinct h.name)  FROM HumanResources h with (nolock), Recipients rp with (nolock) WHERE  h.[Type] = 'RECIPTYPE' AND ISNULL(MobileAlert , 0) = 1   and h.PersonID=rp.UniqueID and rp.AccountNo=r.[Client Code]  ) as group_alerts  from Roster r  INNER JOIN Recipients re ON re.accountno = r.[client code]  INNER JOIN itemtypes itm ON itm.Title=r.[Service Type] AND PROCESSCLASSIFICATION IN ('OUTPUT','EVENT')   INNER JOIN HumanResourceTypes ht ON r.[program]=ht.[name] And ht.[GROUP] = 'PROGRAMS'   INNER JOIN UserInfo us ON us.staffcode = r.[carer code]  LEFT JOIN eziTracker_Log ez ON ez.jobno = r.recordno  LEFT JOIN CSTDAOutlets lo ON lo.[name] = r.ServiceSetting  WHERE        [Carer Code] in (@CarerCode)  And abs(datediff(DY,date,getDate()))<= isnull(MobileFutureLimit,10)  AND isnull(itm.appexclude1,0)=0  order by [date] desc,[start time],RecordNo; " & SqlStmt2 & " End "
+        SqlStmt = " Create procedure getMonthRoster(@CarerCode varchar(Max),@username varchar(Max)) as begin    SELECT RecordNo,[carer code],[client code],servicesetting,[Date],Duration,Program,[Service Type], [Dayno],[Monthno],[YearNo],[blockNo],[Service Description],r.[notes],r.[type],KM ,r.billto as Debtor, isnull(itm.InfoOnly,0) as InfoOnly, isnull(itm.DisplayFeeInApp,0) as DisplayFeeInApp, isnull(itm.DisplayDebtorInApp,0) as DisplayDebtorInApp, isnull(re.ACCOUNTINGIDENTIFIER,'') as ACCOUNTINGIDENTIFIER, isnull(itm.ItemType,'') as ItemType, isnull(itm.minorgroup,'') as minorgroup  , isnull(ht.UserYesNo6,0) as MyOwnCarStatus, isnull(r.Disable_Shift_start_Alarm,0) as Disable_Shift_start_Alarm, isnull(r.Disable_Shift_End_Alarm,0) as Disable_Shift_End_Alarm , isnull(TA_MultiShift,0) as TA_MultiShift, ISNULL(lo.addressline1, '') + ' ' + ISNULL(lo.suburb, '') AS Address, CASE WHEN [start time] = '24:00' THEN '00:00' ELSE  replace([start time],'.',':') end as [start time], case when isnull(r.TA_EXCLUDEGEOLOCATION,'')='' then 0 else r.TA_EXCLUDEGEOLOCATION end as TA_EXCLUDEGEOLOCATION , case when isnull(itm.TA_EXCLUDEGEOLOCATION,'')='' then 0 else itm.TA_EXCLUDEGEOLOCATION end as TA_EXCLUDEGEOLOCATION2, CASE WHEN isnull(itm.appexclude1,'')='' then 0 else itm.appexclude1 end as appexclude1, CASE       WHEN ISNULL(itm.itemtype, '') <> '' THEN itm.itemtype      WHEN ISNULL(itm.billtext, '') <> '' THEN itm.billtext  ELSE itm.title END as MTAServiceType, (r.billqty * r.[unit bill rate]) +  CASE WHEN isnull(ht.GSTRate, 0) = 0 THEN 0  ELSE (r.billqty * r.[unit bill rate]) * (ht.GSTRate/100)  End as Fee, year(ez.lodatetime) as test, case when year(isnull(ez.DateTime, '1900')) = '1900' then 0 else 1 end as started, case when year(isnull(ez.lodatetime, '1900')) = '1900' then 0 else 1 end as completed, isnull(ez.datetime, 0 ) as started1, isnull(ez.lodatetime, 0 ) as completed1,  case        when isnull(r.TAMode,'')='' then               case                      when isnull(itm.TA_LOGINMODE,-1)=-1 then (select top 1 isnull(TMMode,0) from userinfo where name=@username and staffcode=@CarerCode)                     else itm.TA_LOGINMODE end       else r.TAMode  end  as TA_LOGINMODE2 , (SELECT top 1 Name  FROM HumanResources h with (nolock), Recipients rp with (nolock) WHERE  h.[Type] = 'RECIPTYPE' AND ISNULL(MobileAlert , 0) = 1    and h.PersonID=rp.UniqueID and rp.AccountNo=r.[Client Code]  ) AS [Group],  (SELECT  count(distinct h.name)  FROM HumanResources h with (nolock), Recipients rp with (nolock) WHERE  h.[Type] = 'RECIPTYPE' AND ISNULL(MobileAlert , 0) = 1   and h.PersonID=rp.UniqueID and rp.AccountNo=r.[Client Code]  ) as group_alerts  from Roster r  INNER JOIN Recipients re ON re.accountno = r.[client code]  INNER JOIN itemtypes itm ON itm.Title=r.[Service Type] AND PROCESSCLASSIFICATION IN ('OUTPUT','EVENT')   INNER JOIN HumanResourceTypes ht ON r.[program]=ht.[name] And ht.[GROUP] = 'PROGRAMS'   INNER JOIN UserInfo us ON us.staffcode = r.[carer code]  LEFT JOIN eziTracker_Log ez ON ez.jobno = r.recordno  LEFT JOIN CSTDAOutlets lo ON lo.[name] = r.ServiceSetting  WHERE        [Carer Code] in (@CarerCode)  And abs(datediff(DY,date,getDate()))<= isnull(MobileFutureLimit,10)  AND isnull(itm.appexclude1,0)=0  order by [date] desc,[start time],RecordNo; End "
         Try
             ' The drop runs before the create so the procedure body is always replaced with the
             ' text above. If the create then fails, the procedure stays missing until a later call
@@ -204,9 +204,8 @@ Partial Public Class DAL_Roster
         End Try
 
         Try
-            ' This runs on every call, not only when the column is new, so AcceptBookings is set
-            ' back to 0 for every user each time.
-            SqlStmt = " Update userinfo set AcceptBookings = 0"
+            ' Only users with no AcceptBookings value yet get 0.
+            SqlStmt = " Update userinfo set AcceptBookings = 0 where AcceptBookings is null"
             cmd.CommandText = SqlStmt
             cmd.ExecuteNonQuery()
         Catch ex As Exception
@@ -315,7 +314,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  EnableViewNoteCases varchar(10) null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -330,7 +329,7 @@ Partial Public Class DAL_Roster
         Catch ex As Exception
 
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
             ' Cleared again so the parameter is not sent with the later text commands on this same
             ' command object.
             cmd.Parameters.Clear()
@@ -376,7 +375,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "alter table EziTracker_Log add Latitude_Start varchar(50), Longitude_Start varchar(50),Location_Start varchar(Max),Latitude_End varchar(50), Longitude_End varchar(50),Location_End varchar(Max)"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -391,7 +390,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE REGISTRATION ADD  StaffLocationUpdateInterval int"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -406,7 +405,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Staff ADD  CurrentLocation  varchar(Max)"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -422,7 +421,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  Signature  image"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -437,7 +436,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Recipients ADD  Signature  image"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -452,7 +451,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Recipients ADD  PinCode  varchar(5)"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -467,7 +466,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  MobileIncident  bit"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -482,7 +481,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE REGISTRATION ADD  mobilegeocodelimit float"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -497,7 +496,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  Security_Token  varchar(50)"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -512,7 +511,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  UserSessionLimit  int"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -530,7 +529,7 @@ Partial Public Class DAL_Roster
             ' when some are absent.
             SqlStmt = "alter table Recipients add DefaultCHGTravelWithinActivity nvarchar(35);" _
                      & "alter table humanresourcetypes  add DefaultCHGTravelWithinActivity nvarchar(35);" _
-                     & "alter table humanresourcetypes  add DefaultCHGTravelWithinActivity nvarchar(35);" _
+                     & "alter table staff  add DefaultCHGTravelWithinActivity nvarchar(35);" _
                      & "alter table staff  add DefaultCHGTravelWithinPayType  nvarchar(35);" _
                      & "alter table humanresourcetypes  add DefaultCHGTravelWithinActivity nvarchar(35);" _
                      & "alter table humanresourcetypes  add DefaultCHGTravelWithinPayType nvarchar(35);" _
@@ -552,7 +551,7 @@ Partial Public Class DAL_Roster
                      & "alter table humanresourcetypes  add DefaultNCTravelBetweenPayType   nvarchar(35);"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -568,7 +567,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  Apply_Goe_Location_Setting  bit"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -584,7 +583,7 @@ Partial Public Class DAL_Roster
             SqlStmt = " ALTER TABLE UserInfo ADD  AllowIncidentEntry  bit, AllowTravelEntry bit ,AllowClientNoteEntry bit, AllowRosterNoteEntry bit "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -599,7 +598,7 @@ Partial Public Class DAL_Roster
             SqlStmt = " ALTER TABLE UserInfo ADD  AllowRegisterSign  bit "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -616,7 +615,7 @@ Partial Public Class DAL_Roster
             SqlStmt = " create table messages (Recordno int,[Type] varchar(20),Recipient varchar(35),StaffID varchar(35),[Message Content] nvarchar(4000),[Sent] datetime,Acknowledged datetime) "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -631,7 +630,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  Enable_Shift_End_Alarm  bit "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -646,7 +645,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Staff ADD  PinCode  int "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -661,7 +660,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Registration add ShowClientPhoneInApp  bit null "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -677,7 +676,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE messages add WorkerAcknowledgedDate  DateTime null "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -692,7 +691,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE messages add WorkerAcknowledged Bit Null "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -708,7 +707,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE itemtypes add appexclude1 Bit Null "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -723,7 +722,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE DeviceReminders add DestinationStaff varchar(50) "
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -738,7 +737,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE registration add TA_TRAVELDEFAULT varchar (25) null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -757,7 +756,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE itemtypes add TA_LOGINMODE integer default(0)"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -774,7 +773,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE itemtypes add  TA_EXCLUDEGEOLOCATION bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -790,7 +789,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE roster add TA_EXCLUDEGEOLOCATION bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -805,7 +804,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo add CheckAlertInterval int null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -820,7 +819,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo add AllowOPNote bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -835,7 +834,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo add AllowCaseNote bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -850,7 +849,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo add AllowIncidentNote bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -865,7 +864,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE REGISTRATION ADD  AppUsesSMTP bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -881,7 +880,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  RosterRequested bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -896,7 +895,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  AllowLeaveEntry bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -912,7 +911,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  EnableRosterDelivery bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -927,7 +926,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Registration ADD  MinimumInternetSpeedForOnline int null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -944,7 +943,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Roster ADD  TAMode int null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 
@@ -960,7 +959,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Registration ADD  GeolocateEnabled bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -977,7 +976,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE Itemtypes ADD  DisplayFeeInApp  bit null ,DisplayDebtorInApp   bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
         Try
@@ -992,7 +991,7 @@ Partial Public Class DAL_Roster
             SqlStmt = "ALTER TABLE UserInfo ADD  AllowViewBookings bit null"
             Execute_command(SqlStmt)
         Finally
-            Dr.Close()
+            If Not IsNothing(Dr) Then Dr.Close()
         End Try
 
 

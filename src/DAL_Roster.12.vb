@@ -82,7 +82,7 @@ Partial Public Class DAL_Roster
                         client_code = MyREAD1.Item("Client Code")
 
                         program = MyREAD1.Item("program")
-                        SqlStmt_tmp = MyREAD1.Item("Service_Type")
+                        SqlStmt_tmp = NullToStr(MyREAD1.Item("Service_Type"))
                     End If
                     If SqlStmt_tmp = "" Then
                         SqlStmt_tmp = servicetype
@@ -254,8 +254,9 @@ Partial Public Class DAL_Roster
         Try
             Dim bmpOrg As Bitmap = byteArrayToImage(Signature)
             Dim bmpResized As New Bitmap(bmpOrg, New Size(64, 32))
-            bmpResized.Save(HttpContext.Current.Server.MapPath("~") & "\WebDocs\f1.jpeg")
+            bmpOrg.Dispose()
             dd = imageToByteArray(bmpResized)
+            bmpResized.Save(HttpContext.Current.Server.MapPath("~") & "\WebDocs\f1.jpeg")
             bmpResized.Dispose()
         Catch ex As Exception
             gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Save_Roster_Signature", ex.ToString)

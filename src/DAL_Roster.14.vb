@@ -315,10 +315,10 @@ Partial Public Class DAL_Roster
 
                     Dim sdr As SqlDataReader = cmd.ExecuteReader
 
-                    Do While sdr.Read
+                    If sdr.Read Then
 
                         s_String = NullToStr(sdr("Detail"))
-                    Loop
+                    End If
                     sdr.Close()
                     b_Status = send_Email(Staff_Email, s_String, Recipient)
                 End Using
@@ -417,9 +417,9 @@ Partial Public Class DAL_Roster
             Dim client_server As New System.Net.Mail.SmtpClient()
             Dim mail_message As New System.Net.Mail.MailMessage()
 
+            client_server.UseDefaultCredentials = False
             client_server.Credentials = New System.Net.NetworkCredential(E.SMTPUser, E.SMTPPassword)
             client_server.Port = 25
-            client_server.UseDefaultCredentials = False
             client_server.Host = E.SMTPServer
 
             mail_message = New System.Net.Mail.MailMessage()

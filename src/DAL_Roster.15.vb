@@ -84,13 +84,13 @@ Partial Public Class DAL_Roster
                         ' pricing branch below.
                         s_NewBillingRate = dtbServiceAgr("Unit Bill Rate")
                         s_NewBillingUnit = dtbServiceAgr("UnitType")
-                        s_NewDatasetType = dtbItem("HACCType")
+                        s_NewDatasetType = NullToStr(dtbItem("HACCType"))
                         s_NewBiller = dtbServiceAgr("ServiceBiller")
                     Else
                         'nothing found
-                        s_NewBillingRate = dtbItem("amount")
-                        s_NewBillingUnit = dtbItem("Unit")
-                        s_NewDatasetType = dtbItem("HACCType")
+                        s_NewBillingRate = NullToStr(dtbItem("amount"))
+                        s_NewBillingUnit = NullToStr(dtbItem("Unit"))
+                        s_NewDatasetType = NullToStr(dtbItem("HACCType"))
                     End If
                 Else
                     '20200209 - Check if Program based billing.

@@ -158,6 +158,7 @@ Partial Public Class DAL_Roster
                             cmd.Parameters.AddWithValue("@Extension", attachement.DocumentType)
                             cmd.Parameters.AddWithValue("@FileName", attachement.FileName)
                             cmd.Parameters.AddWithValue("@DocPath", attachement.OriginalLocation)
+                            data_FileData = Nothing
                             Try
                                 Using reader As SqlDataReader = cmd.ExecuteReader()
                                     While reader.Read()
@@ -248,7 +249,7 @@ Partial Public Class DAL_Roster
                             tempG_Recipient.Name = Roster_Period.Client_code
                             tempG_Recipient.AccountNo = Roster_Period.Client_code
                             tempG_Recipient.RecordNo = Roster_Period.RecordNo
-                            tempG_Recipient.RosterType = Roster_Period.Roster_Type
+                            tempG_Recipient.RosterType = NullToStr(reader("type"), False, False, 0, "0")
                             tempG_Recipient.PickUpAddress1 = "-"
                             tempG_Recipient.Status = "1"
                             tempG_Recipient.DropOffAddress1 = "-"
@@ -266,7 +267,7 @@ Partial Public Class DAL_Roster
                                 tempG_Recipient.Name = Roster_Period.Client_code
                                 tempG_Recipient.AccountNo = Roster_Period.Client_code
                                 tempG_Recipient.RecordNo = Roster_Period.RecordNo
-                                tempG_Recipient.RosterType = Roster_Period.Roster_Type
+                                tempG_Recipient.RosterType = NullToStr(reader("type"), False, False, 0, "0")
                                 tempG_Recipient.PickUpAddress1 = "-"
                                 tempG_Recipient.Status = "1"
                                 tempG_Recipient.DropOffAddress1 = "-"

@@ -20,11 +20,12 @@ Partial Public Class DAL_Roster
             'PublishToApp added here to get only the files which is allowed to send to the app - added on 07/01/2020
             SqlStmt = "select Doc_ID,[Title],Created,[status],'' CareDomian,'' Disciplne, '' Program,Classification,Category,modified,FileName,OriginalLocation,DocumentType,DocumentGroup," &
                         "isnull((select top 1 SharedDocumentPath from Registration ),'') as SharedDocumentPath " &
-                        " from documents  where PersonId=@PersonId and [DeletedRecord]=0 and isnull(PublishToApp,0)=1"
+                        " from documents  where PersonId=@PersonId and [DeletedRecord]=0 and isnull(PublishToApp,0)=1 and (@DocumentGroup='' or DocumentGroup=@DocumentGroup)"
             Using SQLConn As SqlConnection = GetConnection()
                 Using SQLComm As New SqlCommand(SqlStmt, SQLConn)
 
                     SQLComm.Parameters.AddWithValue("@PersonId", PersonId)
+                    SQLComm.Parameters.AddWithValue("@DocumentGroup", If(DocumentGroup, ""))
                     SQLConn.Open()
                     Dim reader As SqlDataReader = SQLComm.ExecuteReader()
                     Dim SharedDocumentPath As String = ""
@@ -264,7 +265,7 @@ Partial Public Class DAL_Roster
 
                 Case "NDIA"
                     NodeText = NodeText.Replace("<", "")
-                    s_DS_Code = NodeText.Replace(">", "")
+                    s_DS_Code = s_DSID
                     SqlStmt = "SELECT RecordNumber, [Service Type] AS AgencyService FROM ServiceOverview SO " & _
                               " INNER JOIN Itemtypes IT ON SO.[Service Type] = IT.Title AND ProcessClassification = 'OUTPUT'" & _
                               " WHERE PersonID = @PersonId AND IT.NDIA_ID =@s_DS_Code"

@@ -139,11 +139,11 @@ Partial Public Class DAL_Roster
         Try
 
             ' Elapsed time since the roster start, worked out on the server clock. A start at
-            ' 09:00:00 read at 11:05:30 gives hh 2 and mm 5, since 7530 seconds % 3600 is 330 and
-            ' 330 / 60 is 5. The time column joins them as "2:5", with no padding on the minutes.
-            Dim curr_time As String = ",convert(varchar,getDate(),108) Curr_Time,DATEDIFF(hh, [start time], convert(varchar,getDate(),108)) hh " &
+            ' 09:00:00 read at 11:05:30 gives hh 2 (7530 seconds / 3600) and mm 5, since 7530
+            ' seconds % 3600 is 330 and 330 / 60 is 5. The time column joins them as "2:5", with no padding on the minutes.
+            Dim curr_time As String = ",convert(varchar,getDate(),108) Curr_Time,DATEDIFF(s, [start time], convert(varchar,getDate(),108)) / 3600 hh " &
                 ",  CONVERT(VARCHAR(5), DATEDIFF(s, [start time], convert(varchar,getDate(),108)) % 3600 / 60)  mm" &
-                ",CONVERT(VARCHAR(5), (DATEDIFF(hh, [start time], convert(varchar,getDate(),108)) - DATEDIFF(dd, [start time], convert(varchar,getDate(),108)) * 24) % 3600) + ':' + CONVERT(VARCHAR(5), DATEDIFF(s, [start time], convert(varchar,getDate(),108)) % 3600 / 60)  time"
+                ",CONVERT(VARCHAR(5), (DATEDIFF(s, [start time], convert(varchar,getDate(),108)) / 3600 - DATEDIFF(dd, [start time], convert(varchar,getDate(),108)) * 24) % 3600) + ':' + CONVERT(VARCHAR(5), DATEDIFF(s, [start time], convert(varchar,getDate(),108)) % 3600 / 60)  time"
 
 
             ' True selects rows by client code and False by carer code. Both bind the same
@@ -380,16 +380,16 @@ Partial Public Class DAL_Roster
         Dim chkList As New List(Of DailyCheckItem)
         Try
 
-            ' The LEFT JOIN keeps items that have no log entry, and their date and time come back
-            ' null. Every matching log row adds its own result row, so one item can show more than
-            ' once. Items are limited to the StaffGroup of the staff record linked to this user
+            ' The LEFT JOIN keeps items that have no log entry today by this user's staff code, and
+            ' their date and time come back null. Every matching log row adds its own result row,
+            ' so an item checked twice today shows twice. Items are limited to the StaffGroup of the staff record linked to this user
             ' name.
             SqlStmt = "  SELECT li.recordnumber, li.Description AS ListItem, li.Embedded AS EmailSupervisorAllowed, li.Note as InfoNote" _
                 & ", cl.DateChecked, cl.Timechecked " _
                 & " FROM DataDomains li" _
                 & " INNER JOIN UserInfo u ON u.[Name] = @StaffCode " _
                 & "INNER JOIN Staff st ON u.StaffCode = st.Accountno" _
-                & " LEFT JOIN CheckList_Log cl ON cl.ListItemId = li.Recordnumber" _
+                & " LEFT JOIN CheckList_Log cl ON cl.ListItemId = li.Recordnumber AND cl.UserCode = u.StaffCode AND cl.DateChecked = convert(varchar,getDate(),111)" _
                 & " WHERE domain = 'DAILYCHECKLIST' AND User1 = 'Daily Health Check'" _
                 & " AND li.User2 = st.StaffGroup"
 

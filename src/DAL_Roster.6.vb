@@ -135,7 +135,6 @@ Partial Public Class DAL_Roster
                             _recipient.Simple_Address = NullToStr(oreader("Simple_Address"), False, False, 0, "-")
                             _recipient.Simple_Address = NullToStr(oreader("Simple_Address"), False, False, 0, "-") + ", " + GetStateFromPostcode(NullToStr(oreader("Postcode"), False, False, 0, ""))
                         End If
-                        _recipient.Simple_Address = NullToStr(oreader("Address"), False, False, 0, "-")
                         _recipientList.Add(_recipient)
                     End If
                     If Not oreader.IsClosed Then
@@ -312,17 +311,18 @@ Partial Public Class DAL_Roster
                         _Roster.Cordinator_Email = NullToStr(oreader("Coordinator_Email"), False, False, 0, "-")
                         _Roster.PinCode = NullToStr(oreader("PinCode"), False, False, 0, "0")
                         _Roster.Email = "-"
-                        _Roster.DateOfBirth = CStr(oreader("DateOfBirth"))
+                        _Roster.DateOfBirth = NullToStr(oreader("DateOfBirth"), False, False, 0, "1900-01-01")
                         ' A DateOfBirth containing "1900" is treated as unknown, and Age is left
                         ' unset.
                         If Not _Roster.DateOfBirth.Contains("1900") Then
-                            ' DateDiff with DateInterval.Year counts calendar-year boundaries, not
-                            ' birthdays. Someone born 31 Dec 1950 is 74 on 1 Jan 2024.
+                            ' DateDiff with DateInterval.Year counts calendar-year boundaries, so a
+                            ' year is taken off while this year's birthday is still to come.
                             Dim Age = DateDiff(DateInterval.Year, Date.Parse(_Roster.DateOfBirth), Today.Date)
+                            If Date.Parse(_Roster.DateOfBirth).AddYears(Age) > Today.Date Then Age -= 1
                             _Roster.Age = CStr(Age)
                         End If
 
-                        _Roster.Mobility = CStr(oreader("Mobility"))
+                        _Roster.Mobility = NullToStr(oreader("Mobility"), False, False, 0, "-")
                         _RosterList.Add(_Roster)
                     Loop
                     If Not oreader.IsClosed Then
@@ -334,7 +334,7 @@ Partial Public Class DAL_Roster
             End Using
 
         Catch ex As Exception
-            gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getRoster_RecipientAll", "User:" & st.User & vbNewLine & _Roster.RecordNo & vbNewLine & ex.ToString)
+            gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getRoster_RecipientAll", "User:" & st.User & vbNewLine & _Roster?.RecordNo & vbNewLine & ex.ToString)
         End Try
         Return _RosterList
     End Function

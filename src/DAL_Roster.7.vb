@@ -69,6 +69,7 @@ Partial Public Class DAL_Roster
                   End If
                   If Not recipient.DateOfBirth.Contains("1900") Then
                      Dim a = DateDiff(DateInterval.Year, DateTime.Parse(recipient.DateOfBirth), Today.Date, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                     If DateTime.Parse(recipient.DateOfBirth).AddYears(a) > Today.Date Then a -= 1
                      recipient.Age = a
                   End If
 
@@ -131,7 +132,10 @@ Partial Public Class DAL_Roster
                Dim oreader As SqlDataReader = cmd.ExecuteReader
 
                While oreader.Read()
-                  recipient = New Recipient
+                  If recipient Is Nothing OrElse recipient.AccountNo <> NullToStr(oreader("AccountNo"), , , , "-") Then
+                     recipient = New Recipient
+                     recipient_list.Add(recipient)
+                  End If
                   recipient.AccountNo = NullToStr(oreader("AccountNo"), , , , "-")
                   recipient.Personid = NullToStr(oreader("Personid"), , , , "-")
                   If recipient.Addresses = "" Then
@@ -147,7 +151,6 @@ Partial Public Class DAL_Roster
                   recipient.Roster_Alerts = "-"
                   recipient.Runsheet_Alerts = NullToStr(oreader("SpecialConsiderations"), , , , "-")
                   recipient.Notes = NullToStr(oreader("Notes"), , , , "-")
-                  recipient_list.Add(recipient)
                End While
                If Not oreader.IsClosed Then oreader.Close()
             End Using
@@ -231,7 +234,7 @@ Partial Public Class DAL_Roster
                oconn.Open()
                Dim oreader As SqlDataReader = cmd.ExecuteReader
 
-               If oreader.Read Then
+               While oreader.Read
                   historyData = New JobData
                   historyData.Carer_Code = NullToStr(oreader("Carer Code"), , , , "")
                   historyData.Client_Code = NullToStr(oreader("Client Code"), , , , "")
@@ -242,7 +245,7 @@ Partial Public Class DAL_Roster
                   historyData.Start_Time = NullToStr(oreader("Start Time"), , , , "")
                   historyObj.Add(historyData)
 
-               End If
+               End While
                If Not oreader.IsClosed Then oreader.Close()
             End Using
             oconn.Close()
@@ -372,7 +375,7 @@ Partial Public Class DAL_Roster
             cd = DateAdd(DateInterval.Minute, DurationInMinutes, CDate(StartTime))
          End If
          CalculateEndTime = cd.TimeOfDay.ToString
-         If CalculateEndTime = "00:00" Then
+         If CalculateEndTime = "00:00:00" Then
             CalculateEndTime = "24:00"
          End If
       Else
@@ -402,13 +405,16 @@ Partial Public Class DAL_Roster
             Return Nothing
 
          End If
-         SqlStmt = "Update Roster WITH (ROWLOCK) set [carer code]=@StaffCode, type=2 where RecordNo=@RecordNo"
+         ' Only an open booking (carer code 'BOOKED') of a recipient in one of the worker's
+         ' branches can be taken, as getBookingRosters lists them.
+         SqlStmt = "Update Roster WITH (ROWLOCK) set [carer code]=@StaffCode, type=2 where RecordNo=@RecordNo and [carer code]='BOOKED'" &
+            " and [client code] in (select AccountNo from Recipients where Branch in (select stf_department from Staff where AccountNo=@StaffCode))"
          Using oconn As SqlConnection = GetConnection()
             Using cmd As New SqlCommand(SqlStmt, oconn)
                cmd.Parameters.AddWithValue("@StaffCode", StaffCode)
                cmd.Parameters.AddWithValue("@RecordNo", RecordNo)
                oconn.Open()
-               cmd.ExecuteNonQuery()
+               If cmd.ExecuteNonQuery() = 0 Then Return False
             End Using
             oconn.Close()
             oconn.Dispose()
@@ -450,7 +456,7 @@ Partial Public Class DAL_Roster
             SqlStmt &= ";Update Roster set HasServiceNotes=1 where recordNo=@PersonId"
          Else
             Dim op_note As String = getUserValue("select isnull(UseOPNoteAsShiftReport,0) as UseOPNoteAsShiftReport from UserInfo where name=@User", username.User)
-            If Note_Type = "OPNOTE" And (op_note = "0" Or op_note.ToLower = "true") Then
+            If Note_Type = "OPNOTE" And (op_note = "1" Or op_note.ToLower = "true") Then
                SqlStmt = "insert into history(detaildate,PersonId,Creator,Detail,PrivateFlag,ExtraDetail1,ExtraDetail2, whocode,PublishToApp) " _
                         & " values(getDate(),@PersonId,@OperatorID,@Note,0,@Note_Type,'#SHIFTREPORT',@WhoCode,1)"
 

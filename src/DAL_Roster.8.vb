@@ -123,7 +123,7 @@ Partial Public Class DAL_Roster
             End If
 
             If No_Receipient Then
-                PersonId = getValue("Select UniqueId from Staff where AccountNo='" & staff & "'")
+                PersonId = getUserValue("Select UniqueId from Staff where AccountNo=@User", staff)
             End If
             SqlStmt = "Insert into [IM_Master](PersonId,[Type],[Service],Severity,[Location],[date],[time],ShortDesc,FullDesc," &
                "ReportedBy,CurrentAssignee,DateReported,Status,program)" &
@@ -210,7 +210,7 @@ Partial Public Class DAL_Roster
 
                         While sdr.Read
                             If Not IsDBNull(sdr("Email")) Then
-                                result &= "," & sdr("Email").ToString
+                                result &= If(result = "", "", ",") & sdr("Email").ToString
                             End If
                         End While
                     End If
@@ -344,14 +344,14 @@ Partial Public Class DAL_Roster
             email.Body = Note
 
             Dim smtp As New System.Net.Mail.SmtpClient()
-            smtp.Credentials = New System.Net.NetworkCredential("sender@mail.example", "<SMTP_PASSWORD>")
+            smtp.Credentials = New System.Net.NetworkCredential("sender@mail.example", Configuration.ConfigurationManager.AppSettings("NotifyMailPassword"))
             smtp.Host = "smtp.gmail.com"
             smtp.Port = 587
             smtp.EnableSsl = True
             smtp.Send(email)
 
         Catch ex As Exception
-
+            gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "send_Email", ex.ToString)
         End Try
     End Sub
     Public Function Set_client_Note(ByVal Recordno As String, ByVal Note As String) As Boolean
@@ -451,7 +451,6 @@ Partial Public Class DAL_Roster
         If IsNothing(location) Or location = "" Then
             location = "-"
         End If
-        location = location.Replace("'", "''")
 
         Dim bRes = False
         Dim Timing_str = ""
@@ -526,9 +525,8 @@ Partial Public Class DAL_Roster
             location = "-"
         End If
         If IsNothing(timeStamp) Or timeStamp = "" Then
-            timeStamp = Now.ToString
+            timeStamp = Now.ToString("yyyy/MM/dd HH:mm")
         End If
-        location = location.Replace("'", "''")
         Try
 
             SqlStmt = "Process_Sleepover"

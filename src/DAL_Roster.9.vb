@@ -33,7 +33,7 @@ Partial Public Class DAL_Roster
         End If
 
         If IsNothing(timeStamp) Or timeStamp = "" Then
-            timeStamp = Now.ToString
+            timeStamp = Now.ToString("yyyy/MM/dd HH:mm")
         End If
 
 
@@ -62,7 +62,7 @@ Partial Public Class DAL_Roster
 
             If timeStamp <> "" And Not IsNothing(timeStamp) Then
 
-                time_stamp = String.Format("{0:yyyy/MM/dd hh:mm:ss tt}", (timeStamp)) + ""
+                time_stamp = String.Format("{0:yyyy/MM/dd hh:mm:ss tt}", CDate(timeStamp)) + ""
             Else
                 time_stamp = "getDate(),"
             End If
@@ -223,7 +223,7 @@ Partial Public Class DAL_Roster
 
         Catch ex As Exception
             msg = ex.ToString
-            If Not IsNothing(transaction) Then
+            If Not IsNothing(transaction) AndAlso Not IsNothing(transaction.Connection) Then
                 transaction.Rollback()
             End If
             gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Process_Group_Jobs", msg)
@@ -260,7 +260,7 @@ Partial Public Class DAL_Roster
 
     Function getFormatedCurrentDateTime(RecordNo As String) As String
         Try
-            SqlStmt = "select convert(varchar, getdate(),111) + ' ' + isnull(left(convert(time, (dateAdd(HOUR,isnull(TimezoneOffset,0),getDate())),111),5),'') Curr_Time " _
+            SqlStmt = "select convert(varchar, dateAdd(HOUR,isnull(TimezoneOffset,0),getDate()),111) + ' ' + isnull(left(convert(time, (dateAdd(HOUR,isnull(TimezoneOffset,0),getDate())),111),5),'') Curr_Time " _
                 & " from Recipients r, Roster t where t.[Client Code]=r.AccountNo and t.RecordNo=@RecordNo"
             Using dbconn As SqlConnection = GetConnection()
                 Using objCommand As New SqlCommand(SqlStmt, dbconn)
@@ -402,7 +402,7 @@ Partial Public Class DAL_Roster
         End If
 
         If IsNothing(timeStamp) Or timeStamp = "" Then
-            timeStamp = Now.ToString
+            timeStamp = Now.ToString("yyyy/MM/dd HH:mm")
         End If
 
         Location = Location.Replace("'", "''")
@@ -414,7 +414,7 @@ Partial Public Class DAL_Roster
 
             TimeSatmpCheck = " and convert(time,'" + timeStamp.Substring(11).Replace("'", "''") + "',114)>=convert(time, [start time],114)"
             Group_Service_obj = Check_Group_Jobs(Recordno, TimeSatmpCheck)
-            If Group_Service_obj.No_Of_Rosters > 1 Then
+            If Group_Service_obj.No_Of_Rosters > 1 And Not cancel Then
                 Return Process_Group_Jobs(Recordno, cancel, Group_Service_obj, Latitude, Longitude, Location, TimeSatmpCheck, timeStamp)
             End If
         Catch ex As Exception

@@ -134,8 +134,8 @@ Partial Public Class DAL_Roster
 
 
             ' @@identity gives the last identity value made in this session, so id ends up as the
-            ' RecordNo of the last attendee row inserted above. The audit below uses it as its
-            ' lower bound.
+            ' RecordNo of the last attendee row inserted above. The audit below goes back from it
+            ' to the first of them.
             stmt += ";select @@identity"
 
             Using _sqlconnection As SqlConnection = GetConnection()
@@ -188,14 +188,14 @@ Partial Public Class DAL_Roster
                     _SqlCommand.ExecuteNonQuery()
 
                     ' Writes one audit row for each '!MULTIPLE' roster row whose RecordNo is at or
-                    ' above @Id in the group shift's service setting. 'MTA' is the operator and
+                    ' above @Id, the first attendee row added, in the group shift's service setting. 'MTA' is the operator and
                     ' the token user is the TraccsUser.
                     Dim auditstr As String = "Insert into [Audit] (Operator,ActionDate,ActionOn,WhoWhatCode,TraccsUser,AuditDescription) " &
                         "select  'MTA',getDate(),'New Attendees added with group shift ' + @RosterRecordNo ,convert(varchar,recordNo),@Creator,'Shift Added by Mobile App MTA'  " &
                         "from roster where recordNo>=@Id and [Carer Code]='!MULTIPLE' and servicesetting in (select ServiceSetting from roster where recordNo=@RosterRecordNo)"
                     _SqlCommand.CommandText = auditstr
                     _SqlCommand.Parameters.AddWithValue("@Creator", _Token.User)
-                    _SqlCommand.Parameters.AddWithValue("@Id", id)
+                    _SqlCommand.Parameters.AddWithValue("@Id", id - str.Length + 1)
                     _SqlCommand.ExecuteNonQuery()
                 End Using
 
@@ -410,7 +410,7 @@ Partial Public Class DAL_Roster
                         _Info.TA_LOGINMODE = NullToStr(reader("TA_LOGINMODE2"), False, False, 0, 0)
                         ' When the first geolocation flag is set, it is used; otherwise the value
                         ' comes from TA_EXCLUDEGEOLOCATION2.
-                        If CBool(reader("TA_EXCLUDEGEOLOCATION")) Then
+                        If CBool(NullToStr(reader("TA_EXCLUDEGEOLOCATION"), False, False, 0, "0")) Then
                             _Info.TA_EXCLUDEGEOLOCATION = NullToStr(reader("TA_EXCLUDEGEOLOCATION"), False, False, 0, "0")
                         Else
                             _Info.TA_EXCLUDEGEOLOCATION = NullToStr(reader("TA_EXCLUDEGEOLOCATION2"), False, False, 0, "0")

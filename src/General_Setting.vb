@@ -115,19 +115,19 @@ Public Class General_Setting
         s_MinutesMM = l_Minutes - (Val(s_HoursHH) * 60)
         If s_HoursHH = "0" Then
             If s_MinutesMM <> "0" Then
-                GetTime = "0:" & s_MinutesMM
+                GetTime = "0:" & Format(Val(s_MinutesMM), "00")
             End If
         Else
             If s_MinutesMM = "0" Then
                 GetTime = s_HoursHH & ":00"
             Else
-                GetTime = s_HoursHH & ":" & s_MinutesMM
+                GetTime = s_HoursHH & ":" & Format(Val(s_MinutesMM), "00")
             End If
         End If
 
     End Function
 
-    Function GetHoursAndMinutes(ByVal l_Minutes As Long, ByVal b_IncludeDecimal As Boolean, ByVal s_DecimalEquivalent As String) As String
+    Function GetHoursAndMinutes(ByVal l_Minutes As Long, ByVal b_IncludeDecimal As Boolean, ByRef s_DecimalEquivalent As String) As String
         '-----------------------------------------------------------------------------------------------------
         '   FUNCTION:   GetHoursAndMinutes()
         '
@@ -200,7 +200,7 @@ Public Class General_Setting
                             Case 8 To 9
                                 Select Case i_Hundreds
                                     Case 0 To 4
-                                        i_Minutes = i_Minutes + 1
+                                        i_Minutes = (i_Hundreds + 1) * 10
                                         s_Time = Format(i_Hours, "00") & ":" & Format(i_Minutes, "00")
                                     Case 5
                                         Select Case i_Hours
@@ -221,7 +221,7 @@ Public Class General_Setting
                             Case 5 To 9
                                 Select Case i_Hundreds
                                     Case 0 To 4
-                                        i_Minutes = i_Minutes + 1
+                                        i_Minutes = (i_Hundreds + 1) * 10
                                         s_Time = Format(i_Hours, "00") & ":" & Format(i_Minutes, "00")
                                     Case 5
                                         Select Case i_Hours
@@ -390,7 +390,7 @@ Public Class General_Setting
             ' example, 23:00 plus 120 minutes gives "01:00:00", and TimeSpan.ToString includes the
             ' seconds.
             CalculateEndTime = GC_New2Date.TimeOfDay.ToString
-            If CalculateEndTime = "00:00" Then
+            If CalculateEndTime = "00:00:00" Then
                 CalculateEndTime = "24:00"
             End If
         Else

@@ -87,20 +87,21 @@ Public Class Global_asax
         'Fix for biometrics sessions
         Try
             Try
-                Active_Sessions = HttpContext.Current.Application("Sessions")
+                Active_Sessions = Application("Sessions")
                 ' Both the user name and the session ID are removed because either may have been
                 ' added. Removing an absent item does nothing.
                 Active_Sessions.Remove(Session("user"))
                 Active_Sessions.Remove(Session.SessionID)
-                HttpContext.Current.Application("Sessions") = Active_Sessions
+                Application("Sessions") = Active_Sessions
             Catch ex As Exception
 
             End Try
 
-            ' The lock covers the read, decrement and write of the visitor count.
-            HttpContext.Current.Application.Lock()
-            Application("visitors_online") = Convert.ToInt64(HttpContext.Current.Application("visitors_online")) - 1
-            HttpContext.Current.Application.UnLock()
+            ' The lock covers the read, decrement and write of the visitor count. Session_End runs
+            ' with no request, so HttpContext.Current is Nothing here and Application is used.
+            Application.Lock()
+            Application("visitors_online") = Convert.ToInt64(Application("visitors_online")) - 1
+            Application.UnLock()
         Catch ex As Exception
 
         End Try

@@ -505,11 +505,12 @@ Partial Public Class DAL_Roster
                     AllString = AllString + " " + Strline
 
                 Loop
+                ss.Close()
                 AllString = AllString.Replace("""", "")
                 AllString = AllString.Replace("&", "")
                 AllString = AllString.Replace("vbCrLf", "")
 
-                Str_AllString = AllString.Split("-")
+                Str_AllString = AllString.Split(New String() {"--------------------------------------------------"}, StringSplitOptions.None)
                 procStmt = Str_AllString(0)
 
 
@@ -521,8 +522,8 @@ Partial Public Class DAL_Roster
                 Using dbUpdateCmd As New SqlCommand(procStmt, objConnection)
                     objConnection.Open()
 
-                    For x = 0 To Str_AllString.Length
-                        procStmt = Str_AllString(0)
+                    For x = 0 To Str_AllString.Length - 1
+                        procStmt = Str_AllString(x)
                         dbUpdateCmd.CommandText = procStmt
                         Try
                             dbUpdateCmd.ExecuteNonQuery()
