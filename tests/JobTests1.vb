@@ -126,6 +126,7 @@ Public Class JobTests1
         Dim tok = Rows1.Worker(F, user)
         Dim client = Rows1.AddRecipient(F)
         Dim shift = Rows1.AddShift(F, staff, client, Rows1.Today, "09:00", 18)
+        Dim second = Rows1.AddShift(F, staff, client, Rows1.Today, "15:00", 6)
         Dim mine = Function(list As Object) CType(list, Object()).Single(Function(r) r("RecordNo") = CStr(shift))
 
         Dim r1 = mine(F.Call("getTimeSheets", New With {.client_code = tok & staff, .client = False}))
@@ -141,6 +142,7 @@ Public Class JobTests1
         Assert.Equal("U" & client, r3("PersonId"))
         Assert.Equal("0", r3("Started"))
         Assert.Equal("2", r3("TA_LOGINMODE"))
+        Assert.Equal("2", r3("Group_Recipients")(0)("RosterType"))
 
         Dim r4 = mine(F.Call("getRoster_Datewise", New With {.Client_code = tok & staff, .rosterDate = Rows1.Today, .client = False, .MobileFutureLimit = "30"}))
         Assert.Equal(client, r4("Client_code"))
@@ -154,7 +156,9 @@ Public Class JobTests1
         Dim one = New JavaScriptSerializer().DeserializeObject(CStr(F.Call("getRoster", New With {.Recordno = tok & shift})))
         Assert.Equal(client, one("Client_code"))
         Assert.Equal("09:00", one("Start_Time"))
-        Dim job = CType(F.Call("getJobs_Data", New With {.Carer_code = tok & staff}), Object()).Single()
+        Dim jobs = CType(F.Call("getJobs_Data", New With {.Carer_code = tok & staff}), Object())
+        Assert.Equal({"09:00", "15:00"}, jobs.Select(Function(j) CStr(j("Start_Time"))).OrderBy(Function(s) s))
+        Dim job = jobs(0)
         Assert.Equal(client, job("Client_Code"))
         Assert.Equal("U" & client, job("ClientUID"))
         Assert.Equal("S" & staff, job("StaffUID"))
@@ -174,6 +178,11 @@ Public Class JobTests1
 
         Assert.True(F.Call("Accept_Booking", New With {.StaffCode = tok & staff, .RecordNo = CStr(shift)}))
         Assert.Equal(staff, F.Sql("SELECT [Carer Code] FROM Roster WHERE RecordNo = @p0", shift))
+        ' A booking already taken, or one of another branch, is not given to the worker.
+        Assert.False(F.Call("Accept_Booking", New With {.StaffCode = tok & staff, .RecordNo = CStr(shift)}))
+        Dim elsewhere = Rows1.AddShift(F, "BOOKED", Rows1.AddRecipient(F, "OTHER" & branch), Rows1.Today, "16:00", 6)
+        Assert.False(F.Call("Accept_Booking", New With {.StaffCode = tok & staff, .RecordNo = CStr(elsewhere)}))
+        Assert.Equal("BOOKED", F.Sql("SELECT [Carer Code] FROM Roster WHERE RecordNo = @p0", elsewhere))
         Assert.Empty(CType(F.Call("getBookingRosters", New With {.AccountNo = tok & staff, .username = user, .RecordNo = "0"}), Object()))
     End Sub
 
@@ -240,6 +249,7 @@ Public Class JobTests1
         F.Sql("INSERT INTO TransportDetail (RosterID, PickUpAddress1, DropOffAddress1) VALUES (@p0, '1 Pick St', '2 Drop St')", group)
         Dim id = CInt(F.Call("Add_Attendee", New With {.RecordNo = tok & group, .AccountNo = c1 & "," & c2}))
         Assert.Equal(id, CInt(F.Sql("SELECT MAX(RecordNo) FROM Roster WHERE ServiceSetting = @p0", hall)))
+        Assert.Equal(2, CInt(F.Sql("SELECT COUNT(*) FROM Audit WHERE ActionOn = @p0", "New Attendees added with group shift " & group)))
         Assert.Equal(2, CInt(F.Sql("SELECT COUNT(*) FROM Roster r JOIN TransportDetail t ON t.RosterID = r.RecordNo WHERE r.ServiceSetting = @p0 AND r.[Carer Code] = '!MULTIPLE' AND r.[Client Code] IN (@p1, @p2) AND r.[Start Time] = '10:00' AND t.PickUpAddress1 = '1 Pick St'", hall, c1, c2)))
 
         Dim ride = Rows1.AddShift(F, staff, c2, Rows1.Today, "08:00", 6)

@@ -44,6 +44,8 @@ Public Class JobTests2
         F.Sql("INSERT INTO PhoneFaxOther (PersonID, [Type], Detail) VALUES ('S13', '<EMAIL>', 'coord13@mail.example')")
         F.Sql("INSERT INTO NamesAndAddresses (PersonID, Address1, Address2, Suburb, Postcode, PrimaryAddress) VALUES ('P13', '1 Main St', '', 'Town', '2000', 1)")
         F.Sql("INSERT INTO PhoneFaxOther (PersonID, [Type], Detail, PrimaryPhone) VALUES ('P13', '<HOME>', '555 013', 1)")
+        ' Born 40 years before tomorrow: 39 until this year's birthday.
+        F.Sql("UPDATE Recipients SET DateOfBirth = @p0 WHERE AccountNo = 'J13 CLIENT'", Date.Today.AddDays(1).AddYears(-40))
         F.Sql("INSERT INTO ItemTypes (Title, BillText) VALUES ('J13 CARE', 'Personal care')")
         Dim rec = AddShift(F, "J13", "J13 CLIENT", Today, "09:30", 6, activity:="J13 CARE")
 
@@ -51,10 +53,12 @@ Public Class JobTests2
         Dim mine = Rows(F.Call("getStaff_Recipient_Detail", New With {.AccountNo = t & "J13", .MobileFutureLimit = "15"})).Single()
         Assert.Equal("J13 CLIENT", mine("AccountNo"))
         Assert.Equal("HOME-555 013", mine("Phone_Numbers"))
+        Assert.Equal("39", mine("Age"))
         Dim detail = Rows(F.Call("getRecipient_Detail", Arg("AccountNo", t & "J13 CLIENT"))).Single()
         Assert.Equal("P13", detail("Personid"))
         Assert.Equal("1 Main St  Town 2000", detail("Addresses"))
         Assert.Equal("Key under mat", detail("Notes"))
+        Assert.Equal("1 Main St, NSW", detail("Simple_Address"))
         Dim shown = F.Call("getRoster_Recipient", Arg("RecordNo", t & rec))
         Dim all = Rows(F.Call("getRoster_RecipientAll", Arg("StaffCode", t & "J13"))).Single()
         Assert.Equal(CStr(rec), all("RecordNo"))
@@ -120,6 +124,8 @@ Public Class JobTests2
 
         Assert.Contains("J16 gloves on", Texts(F.Call("getCheckList", Arg("Fontra", t & "x")), "ItemName"))
         Assert.Contains("J16 no fever", Texts(F.Call("getDailyCheckList", Arg("Fontra", t & "x")), "ListItem"))
+        F.Sql("INSERT INTO CheckList_Log (UserCode, ListItemID, DateChecked, Timechecked) VALUES ('J16 OTHER', @p0, @p1, '08:00')", CInt(item), Today)
+        F.Sql("INSERT INTO CheckList_Log (UserCode, ListItemID, DateChecked, Timechecked) VALUES ('J16', @p0, @p1, '08:00')", CInt(item), Date.Today.AddDays(-1).ToString("yyyy/MM/dd", Globalization.CultureInfo.InvariantCulture))
         Assert.True(F.Call("addCheckList", New With {.StaffCode = t & "J16", .ItemIds = CStr(CInt(item))}))
         Dim logged = Rows(F.Call("getDailyCheckList_log", Arg("StaffCode", t & "j16"))).Single()
         Assert.Equal("J16 no fever", logged("ListItem"))
@@ -176,6 +182,7 @@ Public Class JobTests2
         Dim doc = Rows(F.Call("getClientDocuments", New With {.PersonId = t & "P18", .DocumentGroup = ""})).Single()
         Assert.Equal("j18.txt", doc("FileName"))
         Assert.Equal("/WebDocs/j18.txt", doc("NewLocation"))
+        Assert.Empty(Rows(F.Call("getClientDocuments", New With {.PersonId = t & "P18", .DocumentGroup = "J18 OTHER GROUP"})))
         Assert.Equal(Convert.ToBase64String(bytes), F.Call("DownloadFile", New With {.fileName = "j18.txt", .RecipientDocFolder = folder}))
         Assert.Equal("/WebDocs/j18.txt", F.Call("Copy_Web_Document", New With {.PersonID = t & "P18", .Extension = ".txt", .FileName = "j18.txt", .DocPath = folder}))
         Assert.Equal("J18 care plan", F.GetPage("/WebDocs/j18.txt"))
@@ -204,6 +211,12 @@ Public Class JobTests2
         Assert.Equal("j19@mail.example", F.Call("get_Incident_Staff_Emails", Arg("IncidentNo", t & incident)))
         Dim list = Rows(F.Call("get_Incident_DistributionLists", New With {.Recipient = t & "J19 CLIENT", .Program = "J19 PROGRAM", .ServiceType = "J19 CARE", .Location = "Kitchen"})).Single()
         Assert.Equal("J19 LEAD", list("Staff"))
+        ' With no recipient, the incident is the staff member's, whose code may hold an apostrophe.
+        F.Sql("INSERT INTO Staff (AccountNo, UniqueID) VALUES ('J19 O''NEIL', 'S19Q')")
+        F.Call("Add_Incident", New With {.PersonId = t & "P19", .Incident_Type = "FALL", .Service = "J19 CARE", .Incident_Severity = "LOW",
+            .Location = "Hall", .Note = "J19 tripped", .staff = "J19 O'NEIL", .OperatorID = "j19", .RecipientCode = "",
+            .Program = "J19 PROGRAM", .No_Receipient = True, .IncidentSummary = "J19 staff trip"})
+        Assert.Equal("S19Q", F.Sql("SELECT PersonId FROM IM_Master WHERE ShortDesc = 'J19 staff trip'"))
     End Sub
 
     <Fact>
@@ -221,6 +234,13 @@ Public Class JobTests2
         Assert.Equal("12", info("KM"))
         Assert.Equal("J20 to the shops", info("Travel_Note"))
         Assert.True(F.Call("KMAgainstTravelOnly", Arg("Staff_AccountNo", t & "J20")))
+        ' Chargeable travel where neither the recipient nor the program names a default activity:
+        ' the activity's own alternative for kilometres is taken.
+        F.Sql("INSERT INTO ItemTypes (Title, ALT_AppKmWithinActivity) VALUES ('J20 CARE', 'J20 CHG KM')")
+        F.Sql("UPDATE Staff SET DefaultCHGTravelWithinPayType = 'J20 CHG PAY' WHERE AccountNo = 'J20'")
+        Dim charged = F.Call("Add_Travel_Roster", New With {.RecordNo = t & rec, .distance = "7", .Travel_Type = "TRAVEL WITHIN", .Charge_Type = "Chargeable",
+            .StartKm = "112", .EndKM = "119", .Notes = "J20 charged", .OwnVehicle = True, .Mobile_Device = "Phone"})
+        Assert.Equal("J20 CLIENT", F.Sql("SELECT [Client Code] FROM Roster WHERE RecordNo = @p0 AND [Service Type] = 'J20 CHG KM' AND [Service Description] = 'J20 CHG PAY'", CInt(charged)))
     End Sub
 
     <Fact>
@@ -232,6 +252,7 @@ Public Class JobTests2
         F.Sql("INSERT INTO DataDomains (Domain, Description, HACCCode) VALUES ('CASE MANAGERS', 'J21 COORD', 'J21')")
         F.Sql("INSERT INTO PhoneFaxOther (PersonID, [Type], Detail) VALUES ('S21', '<EMAIL>', 'coord21@mail.example')")
         F.Sql("INSERT INTO History (PersonID, DetailDate, Detail, PrivateFlag, DeletedRecord, ExtraDetail1) VALUES ('S21', getDate(), 'J21 please call the family', 0, 0, 'OPNOTE')")
+        F.Sql("INSERT INTO History (PersonID, DetailDate, Detail, PrivateFlag, DeletedRecord, ExtraDetail1) VALUES ('S21', dateAdd(day, -1, getDate()), 'J21 older note', 0, 0, 'OPNOTE')")
         F.Sql("INSERT INTO messages ([Type], Recipient, StaffID, [Message Content], [Sent], Acknowledged) VALUES ('ALERT', 'P21', 'S21', 'J21 gate is locked', getDate(), getDate())")
         F.Sql("INSERT INTO HumanResources (PersonID, [Type], Name, MobileAlert) VALUES ('P21', 'RECIPTYPE', 'J21 FALLS RISK', 1)")
 
@@ -252,6 +273,7 @@ Public Class JobTests2
         Assert.Contains("J21 please call the family", mail)
         Assert.Contains("coord21@mail.example", mail)
         Assert.Contains("Note created for client J21 CLIENT", mail)
+        Assert.DoesNotContain("J21 older note", mail)
     End Sub
 
     <Fact>
