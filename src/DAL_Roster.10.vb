@@ -531,7 +531,6 @@ Partial Public Class DAL_Roster
                      & "alter table humanresourcetypes  add DefaultCHGTravelWithinActivity nvarchar(35);" _
                      & "alter table staff  add DefaultCHGTravelWithinActivity nvarchar(35);" _
                      & "alter table staff  add DefaultCHGTravelWithinPayType  nvarchar(35);" _
-                     & "alter table humanresourcetypes  add DefaultCHGTravelWithinActivity nvarchar(35);" _
                      & "alter table humanresourcetypes  add DefaultCHGTravelWithinPayType nvarchar(35);" _
                      & "alter table Staff  add DefaultNCTravelWithinProgram nvarchar(35);" _
                      & "alter table humanresourcetypes  add DefaultNCTravelWithinProgram nvarchar(35);" _
