@@ -15,8 +15,8 @@ Public Class DALHelper
         ConfigurationManager.ConnectionStrings("conStr").ToString()
     End Sub
 
-    Public Sub setConnectionString(EncriptedConnectionString)
-        ConnectionString = EncriptedConnectionString
+    Public Sub setConnectionString(newConnectionString)
+        ConnectionString = newConnectionString
     End Sub
 
     ''' <summary>

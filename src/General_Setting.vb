@@ -169,17 +169,16 @@ Public Class General_Setting
         ' (first character of minute part). Also first & 2nd digits of minute part.
         '
         Dim i_Hours As Integer
-        Dim i_Hundreds As Integer
+        Dim i_Tens As Integer
         Dim i_Minutes As Integer
-        Dim i_IncrementA As Integer
-        Dim i_IncrementB As Integer
+        Dim i_Units As Integer
         Dim s_Minutes As String
 
         i_Hours = Val(Left(s_Time, 2))
         s_Minutes = Right(s_Time, 2)
         i_Minutes = Val(s_Minutes)
-        i_Hundreds = Val(Left(s_Minutes, 1))
-        i_IncrementB = Val(Right(s_Minutes, 1))
+        i_Tens = Val(Left(s_Minutes, 1))
+        i_Units = Val(Right(s_Minutes, 1))
         Select Case s_RoundDirection
             ' Results past :59 move to the next hour. In hour 23 they become "24:00" rather than
             ' wrapping to "00:00". An s_RoundTo value not listed here leaves the reformatted time
@@ -187,20 +186,20 @@ Public Class General_Setting
             Case "+"
                 Select Case s_RoundTo
                     Case 5
-                        Select Case i_IncrementB
+                        Select Case i_Units
                             Case 0 To 2
                                 ' The tens digit and "0" are joined as text and then stored as a
                                 ' number. With a tens digit of 4, minutes 40 to 42 give 40, and 43
                                 ' to 47 give 45 below.
-                                i_Minutes = Val(Trim(Str(i_Hundreds))) & "0"
+                                i_Minutes = Val(Trim(Str(i_Tens))) & "0"
                                 s_Time = Format(i_Hours, "00") & ":" & Format(i_Minutes, "00")
                             Case 3 To 7
-                                i_Minutes = Val(Trim(Str(i_Hundreds))) & "5"
+                                i_Minutes = Val(Trim(Str(i_Tens))) & "5"
                                 s_Time = Format(i_Hours, "00") & ":" & Format(i_Minutes, "00")
                             Case 8 To 9
-                                Select Case i_Hundreds
+                                Select Case i_Tens
                                     Case 0 To 4
-                                        i_Minutes = (i_Hundreds + 1) * 10
+                                        i_Minutes = (i_Tens + 1) * 10
                                         s_Time = Format(i_Hours, "00") & ":" & Format(i_Minutes, "00")
                                     Case 5
                                         Select Case i_Hours
@@ -214,14 +213,14 @@ Public Class General_Setting
                                 End Select
                         End Select
                     Case 10
-                        Select Case i_IncrementB
+                        Select Case i_Units
                             Case 0 To 4
-                                i_Minutes = Val(Trim(Str(i_Hundreds))) & "0"
+                                i_Minutes = Val(Trim(Str(i_Tens))) & "0"
                                 s_Time = Format(i_Hours, "00") & ":" & Format(i_Minutes, "00")
                             Case 5 To 9
-                                Select Case i_Hundreds
+                                Select Case i_Tens
                                     Case 0 To 4
-                                        i_Minutes = (i_Hundreds + 1) * 10
+                                        i_Minutes = (i_Tens + 1) * 10
                                         s_Time = Format(i_Hours, "00") & ":" & Format(i_Minutes, "00")
                                     Case 5
                                         Select Case i_Hours
@@ -376,20 +375,20 @@ Public Class General_Setting
         ' Check start time is valid. If so, complete the date & add duration. Convert back to time. 
         ' Format as secified.
         '
-        Dim GC_New2Date As Date
+        Dim EndDateTime As Date
         If IsDate(StartTime) = True Then
             ' Day and month are both 01, so the fixed date reads the same whether the culture puts
             ' the day or the month first. Prefixing it lets CDate produce a full date for DateAdd.
             StartTime = "01/01/1900 " & StartTime
             If s_Format <> "" Then
-                GC_New2Date = DateAdd(DateInterval.Minute, DurationInMinutes, CDate(StartTime))
+                EndDateTime = DateAdd(DateInterval.Minute, DurationInMinutes, CDate(StartTime))
             Else
-                GC_New2Date = DateAdd(DateInterval.Minute, DurationInMinutes, CDate(StartTime))
+                EndDateTime = DateAdd(DateInterval.Minute, DurationInMinutes, CDate(StartTime))
             End If
             ' Only the time of day is kept, so a duration that runs past midnight wraps. For
             ' example, 23:00 plus 120 minutes gives "01:00:00", and TimeSpan.ToString includes the
             ' seconds.
-            CalculateEndTime = GC_New2Date.TimeOfDay.ToString
+            CalculateEndTime = EndDateTime.TimeOfDay.ToString
             If CalculateEndTime = "00:00:00" Then
                 CalculateEndTime = "24:00"
             End If
@@ -507,8 +506,7 @@ Public Class General_Setting
         ' Converting to Integer rounds to the nearest block. "08:13" gives 96 + 3 (13 / 5 = 2.6) =
         ' 99, while "08:12" gives 96 + 2 = 98.
         Dim RndedMin As Integer = min / 5
-        Dim RndedMinutes As Integer = RndedHrs + RndedMin
-        Return RndedMinutes
+        Return RndedHrs + RndedMin
     End Function
 
     ''' <summary>
@@ -687,7 +685,6 @@ Public Class General_Setting
                             ByRef s_Status As String) As Boolean
         ' Returns the start / end dates for given cycle / pay start day / pay period length combination.
         '
-        Dim RetVal As Boolean = False
         Dim sDay As String = ""
         Dim sEndDay As String = ""
 
@@ -745,8 +742,7 @@ Public Class General_Setting
                 s_StartDate = "1905/05/" & sDay
                 s_EndDate = "1905/05/" & sEndDay
         End Select
-        RetVal = True
-        Return RetVal
+        Return True
 
     End Function
 
@@ -791,8 +787,6 @@ Public Class General_Setting
 
     Function Capitalisation(ByVal sString As String) As String
         Dim s As String
-        Dim s1 As String
-        Dim s2 As String
 
 
         ' Proper case is applied first, and each fix below corrects only the first match. For
