@@ -234,14 +234,12 @@ Partial Public Class DAL_Roster
 
     Public Function GetStaffUniqueID(ByVal s_AccountNo As String) As String
         Dim s_SQL As String = "select UniqueID from Staff where AccountNo = '" & Replace(s_AccountNo, "'", "''") & "'"
-        Dim s_Ans As String = getValue(s_SQL)
-        Return s_Ans
+        Return getValue(s_SQL)
     End Function
 
     Public Function GetRecipientUniqueID(ByVal s_AccountNo As String) As String
         Dim s_SQL As String = "select UniqueID from Recipients where AccountNo = '" & Replace(s_AccountNo, "'", "''") & "'"
-        Dim s_Ans As String = getValue(s_SQL)
-        Return s_Ans
+        Return getValue(s_SQL)
     End Function
 
     Public Function GetEmailAddress(ByVal s_Person As String, ByVal s_Type As String, Optional ByVal b_SMS As Boolean = False) As String

@@ -168,7 +168,6 @@ Partial Public Class DAL_Roster
             Using conn As SqlClient.SqlConnection = GetConnection()
                 Using cmd As New SqlClient.SqlCommand(SqlStmt, conn)
                     Dim reader As SqlClient.SqlDataReader
-                    Dim itm As Roster_Info
                     cmd.Parameters.AddWithValue("@ClientCode", Client_code)
                     cmd.Parameters.AddWithValue("@RosterDate", rosterDate)
                     cmd.Parameters.AddWithValue("@MobileFutureLimit", MobileFutureLimit)
@@ -176,8 +175,7 @@ Partial Public Class DAL_Roster
                     reader = cmd.ExecuteReader()
 
                     While reader.Read()
-                        itm = Map_Roster_Info(reader)
-                        empList.Add(itm)
+                        empList.Add(Map_Roster_Info(reader))
                     End While
 
                     If Not reader.IsClosed Then
@@ -212,8 +210,7 @@ Partial Public Class DAL_Roster
     ''' the year. The Date argument is converted implicitly from the string the caller passes.
     ''' </summary>
     Public Function get_formated_date(dt As Date) As String
-        Dim dat As String = CStr(dt.Day) & "/" & CStr(dt.Month) & "/" & CStr(dt.Year)
-        Return dat
+        Return CStr(dt.Day) & "/" & CStr(dt.Month) & "/" & CStr(dt.Year)
     End Function
 
     ''' <summary>

@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports gen_seting
 Imports System.Web
 Imports System.Web.Hosting
 

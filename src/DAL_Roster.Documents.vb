@@ -66,7 +66,6 @@ Partial Public Class DAL_Roster
                                     filePath = currentDocuments.OriginalLocation & "\" & NullToStr(reader("FileName"))
                                 End If
                             End If
-                            Dim tocreated As String = ServicePath & "\" & NullToStr(reader("FileName"))
                             currentDocuments.NewLocation = "/WebDocs/" & toCopy
 
                             Try
@@ -162,7 +161,6 @@ Partial Public Class DAL_Roster
                                     filePath = currentDocuments.OriginalLocation & "\" & NullToStr(reader("FileName"))
                                 End If
                             End If
-                            Dim tocreated As String = ServicePath & "\" & NullToStr(reader("FileName"))
                             currentDocuments.NewLocation = "/WebDocs/" & toCopy
 
                         Catch ex As Exception
@@ -305,9 +303,7 @@ Partial Public Class DAL_Roster
     End Function
 
     Private Function Wrap(ByVal s_Label As Object, ByVal s_Text As Object) As String
-        Dim s_Wrapped As String = ""
-        s_Wrapped = "<" & s_Label & ">" & s_Text & "<" & s_Label & "/>"
-        Return s_Wrapped
+        Return "<" & s_Label & ">" & s_Text & "<" & s_Label & "/>"
     End Function
 
     Private Function UnWrap(ByVal s_WrappedString As String, ByVal s_Label As String) As String

@@ -482,7 +482,7 @@ Partial Public Class DAL_Roster
                         Group_Service_obj.StaffId = NullToStr(objDR.Item("staffId").ToString, False, False, 0L, "")
                         Group_Service_obj.RosterDate = NullToStr(objDR.Item("Date").ToString, False, False, 0L, "")
                         Group_Service_obj.ServiceSetting = NullToStr(objDR.Item("ServiceSetting").ToString, False, False, 0L, "")
-                        Group_Service_obj.RecordNo = (Recordno).ToString
+                        Group_Service_obj.RecordNo = Recordno
 
                     End If
                     If Not objDR.IsClosed Then

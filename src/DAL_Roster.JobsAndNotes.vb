@@ -7,11 +7,11 @@ Partial Public Class DAL_Roster
 
    Public Function getStaff_Recipient_Detail(ByVal AccountNo As String, ByVal MobileFutureLimit As String) As List(Of Recipient)
 
-      Dim username As Security_Token = Nothing
-      username = Check_Security_Token(AccountNo)
-      If Authenticate_Security_Token(username.User, username.p) = True Then
+      Dim token As Security_Token = Nothing
+      token = Check_Security_Token(AccountNo)
+      If Authenticate_Security_Token(token.User, token.p) = True Then
 
-         AccountNo = username.Parameter_Value
+         AccountNo = token.Parameter_Value
 
       Else
 
@@ -27,7 +27,7 @@ Partial Public Class DAL_Roster
          MobileFutureLimit = "15"
       End If
 
-      Dim user As String = username.User
+      Dim user As String = token.User
       Dim recipient As Recipient = Nothing
       Dim recipient_list As New List(Of Recipient)
 
@@ -89,18 +89,18 @@ Partial Public Class DAL_Roster
          End Using
 
       Catch ex As Exception
-         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getStaff_Recipient_Detail", "User:" & username.User & vbCrLf & ex.ToString)
+         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getStaff_Recipient_Detail", "User:" & token.User & vbCrLf & ex.ToString)
       End Try
 
       Return recipient_list
    End Function
 
    Public Function getAll_Recipient_Detail(ByVal Fontra As String) As List(Of Recipient)
-      Dim username As Security_Token = Nothing
-      username = Check_Security_Token(Fontra)
-      If Authenticate_Security_Token(username.User, username.p) = True Then
+      Dim token As Security_Token = Nothing
+      token = Check_Security_Token(Fontra)
+      If Authenticate_Security_Token(token.User, token.p) = True Then
 
-         Fontra = username.Parameter_Value
+         Fontra = token.Parameter_Value
 
       Else
 
@@ -160,7 +160,7 @@ Partial Public Class DAL_Roster
          End Using
 
       Catch ex As Exception
-         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getAll_Recipient_Detail", "User:" & username.User & vbCrLf & ex.ToString)
+         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getAll_Recipient_Detail", "User:" & token.User & vbCrLf & ex.ToString)
       End Try
 
       Return recipient_list
@@ -209,12 +209,12 @@ Partial Public Class DAL_Roster
 #Region "call_roster_info"
    Public Function getJobs_Data(ByVal Carer_code As String) As List(Of JobData)
 
-      Dim username As Security_Token = Nothing
+      Dim token As Security_Token = Nothing
       Try
-         username = Check_Security_Token(Carer_code)
-         If Authenticate_Security_Token(username.User, username.p) = True Then
+         token = Check_Security_Token(Carer_code)
+         If Authenticate_Security_Token(token.User, token.p) = True Then
 
-            Carer_code = username.Parameter_Value
+            Carer_code = token.Parameter_Value
 
          Else
 
@@ -223,27 +223,27 @@ Partial Public Class DAL_Roster
          End If
 
 
-         Dim historyObj As List(Of JobData) = New List(Of JobData)
+         Dim jobs As List(Of JobData) = New List(Of JobData)
          SqlStmt = "SELECT st.UniqueID AS StaffUID, ro.[Carer Code], re.UniqueID AS ClientUID, ro.[Client Code], [Date] AS rosterDate, [Start Time], Duration FROM Roster ro INNER JOIN Recipients re ON ro.[Client Code] = re.[Accountno] INNER JOIN Staff st ON ro.[Carer Code] = st.[Accountno] WHERE ro.[Carer code]=@Carer_code"
          Using oconn As SqlConnection = GetConnection()
             Using cmd As New SqlCommand(SqlStmt, oconn)
 
-               Dim historyData As JobData
+               Dim job As JobData
                cmd.Parameters.AddWithValue("@Carer_code", Carer_code)
 
                oconn.Open()
                Dim oreader As SqlDataReader = cmd.ExecuteReader
 
                While oreader.Read
-                  historyData = New JobData
-                  historyData.Carer_Code = NullToStr(oreader("Carer Code"), , , , "")
-                  historyData.Client_Code = NullToStr(oreader("Client Code"), , , , "")
-                  historyData.ClientUID = NullToStr(oreader("ClientUID"), , , , "")
-                  historyData.Duration = NullToStr(oreader("Duration"), , , , "")
-                  historyData.rosterDate = NullToStr(oreader("rosterDate"), , , , "")
-                  historyData.StaffUID = NullToStr(oreader("StaffUID"), , , , "")
-                  historyData.Start_Time = NullToStr(oreader("Start Time"), , , , "")
-                  historyObj.Add(historyData)
+                  job = New JobData
+                  job.Carer_Code = NullToStr(oreader("Carer Code"), , , , "")
+                  job.Client_Code = NullToStr(oreader("Client Code"), , , , "")
+                  job.ClientUID = NullToStr(oreader("ClientUID"), , , , "")
+                  job.Duration = NullToStr(oreader("Duration"), , , , "")
+                  job.rosterDate = NullToStr(oreader("rosterDate"), , , , "")
+                  job.StaffUID = NullToStr(oreader("StaffUID"), , , , "")
+                  job.Start_Time = NullToStr(oreader("Start Time"), , , , "")
+                  jobs.Add(job)
 
                End While
                If Not oreader.IsClosed Then oreader.Close()
@@ -252,9 +252,9 @@ Partial Public Class DAL_Roster
             oconn.Dispose()
 
          End Using
-         Return historyObj
+         Return jobs
       Catch ex As Exception
-         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getJobs_Data", "User:" & username.User & vbCrLf & ex.ToString)
+         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getJobs_Data", "User:" & token.User & vbCrLf & ex.ToString)
          Return Nothing
       End Try
 
@@ -264,11 +264,11 @@ Partial Public Class DAL_Roster
       Dim str As String
       Dim retValue As String = 0
 
-      Dim username As Security_Token = Nothing
-      username = Check_Security_Token(Recordno)
-      If Authenticate_Security_Token(username.User, username.p) = True Then
+      Dim token As Security_Token = Nothing
+      token = Check_Security_Token(Recordno)
+      If Authenticate_Security_Token(token.User, token.p) = True Then
 
-         Recordno = username.Parameter_Value
+         Recordno = token.Parameter_Value
 
       Else
 
@@ -302,7 +302,7 @@ Partial Public Class DAL_Roster
          End Using
 
       Catch ex As Exception
-         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Job_Already_Started", "User:" & username.User & vbCrLf & ex.ToString)
+         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Job_Already_Started", "User:" & token.User & vbCrLf & ex.ToString)
          Return 0
       End Try
       Return retValue
@@ -310,11 +310,11 @@ Partial Public Class DAL_Roster
 
    Public Function Job_status(ByVal Recordno As String) As String
       Dim retValue As String = ""
-      Dim username As Security_Token = Nothing
-      username = Check_Security_Token(Recordno)
-      If Authenticate_Security_Token(username.User, username.p) = True Then
+      Dim token As Security_Token = Nothing
+      token = Check_Security_Token(Recordno)
+      If Authenticate_Security_Token(token.User, token.p) = True Then
 
-         Recordno = username.Parameter_Value
+         Recordno = token.Parameter_Value
 
       Else
 
@@ -346,7 +346,7 @@ Partial Public Class DAL_Roster
          End Using
 
       Catch ex As Exception
-         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Job_status", "User:" & username.User & vbCrLf & ex.ToString)
+         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Job_status", "User:" & token.User & vbCrLf & ex.ToString)
          Return False
       End Try
       Return retValue
@@ -393,12 +393,12 @@ Partial Public Class DAL_Roster
 
    Function Accept_Booking(ByVal StaffCode As String, ByVal RecordNo As String) As Boolean
 
-      Dim username As Security_Token = Nothing
+      Dim token As Security_Token = Nothing
       Try
-         username = Check_Security_Token(StaffCode)
-         If Authenticate_Security_Token(username.User, username.p) = True Then
+         token = Check_Security_Token(StaffCode)
+         If Authenticate_Security_Token(token.User, token.p) = True Then
 
-            StaffCode = username.Parameter_Value
+            StaffCode = token.Parameter_Value
 
          Else
 
@@ -421,30 +421,30 @@ Partial Public Class DAL_Roster
          End Using
          Return True
       Catch ex As Exception
-         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Accept_Booking", "User:" & username.User & vbCrLf & ex.ToString)
+         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Accept_Booking", "User:" & token.User & vbCrLf & ex.ToString)
          Return False
       End Try
    End Function
 
    Function Add_client_Note(ByVal RecipientCode As String, ByVal PersonId As String, ByVal OperatorID As String, ByVal Note As String, ByVal Note_Type As String, ByVal WhoCode As String) As Boolean
 
-      Dim username As Security_Token = Nothing
+      Dim token As Security_Token = Nothing
       Try
-         username = Check_Security_Token(RecipientCode)
-         If Authenticate_Security_Token(username.User, username.p) = True Then
+         token = Check_Security_Token(RecipientCode)
+         If Authenticate_Security_Token(token.User, token.p) = True Then
 
-            RecipientCode = username.Parameter_Value
+            RecipientCode = token.Parameter_Value
 
          Else
 
             Return Nothing
 
          End If
-         Dim sql As String = ""
-         sql = getValue("select isnull(DefaultAppNoteCategory,'') as DefaultAppNoteCategory from Registration")
+         Dim defaultCategory As String = ""
+         defaultCategory = getValue("select isnull(DefaultAppNoteCategory,'') as DefaultAppNoteCategory from Registration")
 
          If Note_Type = "SVCNOTE" Then
-            Dim svc_note As String = getUserValue("select isnull(UseServiceNoteAsShiftReport,0) as UseServiceNoteAsShiftReport from UserInfo where name=@User", username.User)
+            Dim svc_note As String = getUserValue("select isnull(UseServiceNoteAsShiftReport,0) as UseServiceNoteAsShiftReport from UserInfo where name=@User", token.User)
             If svc_note = "0" Or svc_note.ToLower = "false" Then
                SqlStmt = "insert into history(detaildate,PersonId,Creator,Detail,PrivateFlag,ExtraDetail1,ExtraDetail2, whocode,PublishToApp) " _
                         & " values(getDate(),@PersonId,@OperatorID,@Note,0,@Note_Type,@Category,@WhoCode,1)"
@@ -455,7 +455,7 @@ Partial Public Class DAL_Roster
 
             SqlStmt &= ";Update Roster set HasServiceNotes=1 where recordNo=@PersonId"
          Else
-            Dim op_note As String = getUserValue("select isnull(UseOPNoteAsShiftReport,0) as UseOPNoteAsShiftReport from UserInfo where name=@User", username.User)
+            Dim op_note As String = getUserValue("select isnull(UseOPNoteAsShiftReport,0) as UseOPNoteAsShiftReport from UserInfo where name=@User", token.User)
             If Note_Type = "OPNOTE" And (op_note = "1" Or op_note.ToLower = "true") Then
                SqlStmt = "insert into history(detaildate,PersonId,Creator,Detail,PrivateFlag,ExtraDetail1,ExtraDetail2, whocode,PublishToApp) " _
                         & " values(getDate(),@PersonId,@OperatorID,@Note,0,@Note_Type,'#SHIFTREPORT',@WhoCode,1)"
@@ -472,14 +472,14 @@ Partial Public Class DAL_Roster
                cmd.Parameters.AddWithValue("@OperatorID", OperatorID)
                cmd.Parameters.AddWithValue("@Note", Note)
                cmd.Parameters.AddWithValue("@Note_Type", Note_Type)
-               cmd.Parameters.AddWithValue("@Category", sql)
+               cmd.Parameters.AddWithValue("@Category", defaultCategory)
                cmd.Parameters.AddWithValue("@WhoCode", WhoCode)
                oconn.Open()
                cmd.ExecuteNonQuery()
                SqlStmt = "Insert into [Audit] (Operator,ActionDate,ActionOn,WhoWhatCode,TraccsUser,AuditDescription) " _
                               & " values( 'MTA',getDate(),@Note_Type,@PersonId,@User,'Note Added by Mobile App MTA') "
                cmd.CommandText = SqlStmt
-               cmd.Parameters.AddWithValue("@User", username.User)
+               cmd.Parameters.AddWithValue("@User", token.User)
                cmd.ExecuteNonQuery()
             End Using
             oconn.Close()
@@ -487,7 +487,7 @@ Partial Public Class DAL_Roster
          End Using
          Return True
       Catch ex As Exception
-         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Add_client_Note", "User:" & username.User & vbCrLf & ex.ToString)
+         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "Add_client_Note", "User:" & token.User & vbCrLf & ex.ToString)
          Return False
       End Try
    End Function
@@ -504,14 +504,14 @@ Partial Public Class DAL_Roster
 
    Function getOP_Case_Notes(ByVal RecipientCode As String, ByVal Note_Type As String) As List(Of OP_Case_Note)
 
-      Dim username As Security_Token = Nothing
+      Dim token As Security_Token = Nothing
       Dim op_casenote As OP_Case_Note
       Dim op_casenote_list As List(Of OP_Case_Note) = Nothing
       Try
-         username = Check_Security_Token(RecipientCode)
-         If Authenticate_Security_Token(username.User, username.p) = True Then
+         token = Check_Security_Token(RecipientCode)
+         If Authenticate_Security_Token(token.User, token.p) = True Then
 
-            RecipientCode = username.Parameter_Value
+            RecipientCode = token.Parameter_Value
 
          Else
 
@@ -548,7 +548,7 @@ Partial Public Class DAL_Roster
          End Using
          Return op_casenote_list
       Catch ex As Exception
-         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getOP_Case_Notes", "User:" & username.User & vbCrLf & ex.ToString)
+         gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "getOP_Case_Notes", "User:" & token.User & vbCrLf & ex.ToString)
          Return Nothing
       End Try
    End Function

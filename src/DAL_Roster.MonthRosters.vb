@@ -9,7 +9,7 @@ Partial Public Class DAL_Roster
     Function getEventsData(ByVal token As String) As List(Of EventData)
 
 
-        Dim DecryptedArray() As String
+        Dim DateParts() As String
         Dim PhoneDeviceID As String = "-"
         Dim UserLogin As String = "-"
         Dim Start_Date As String
@@ -20,13 +20,13 @@ Partial Public Class DAL_Roster
         Dim DataRow As EventData
         Try
             If Strings.Right(token, 21).Contains(",") Then
-                DecryptedArray = Strings.Right(token, 21).Split(",")
+                DateParts = Strings.Right(token, 21).Split(",")
             ElseIf Strings.Right(token, 21).Contains("-") Then
-                DecryptedArray = Strings.Right(token, 21).Split("-")
+                DateParts = Strings.Right(token, 21).Split("-")
             End If
 
-            Start_Date = DecryptedArray(0)
-            End_Date = DecryptedArray(1)
+            Start_Date = DateParts(0)
+            End_Date = DateParts(1)
 
             token = DecryptValue(Strings.Left(token, Len(token) - 22))
             Dim tokenArray() As String = token.Split("`")

@@ -4,7 +4,6 @@ Partial Public Class DAL_Roster
 
     Public Function getOP_Case_NoteSingle(ByVal StaffCode As String, RecipientsCodes As String) As List(Of OP_Case_Note)
 
-        Dim cnt As Integer = 0
         Dim result As List(Of OP_Case_Note) = Nothing
 
         Dim oOP_Case_Note As OP_Case_Note = Nothing
@@ -58,7 +57,6 @@ Partial Public Class DAL_Roster
 
     Public Function getOP_Case_NoteAll(ByVal StaffCode As String, RecipientsCodes As String) As List(Of OP_Case_Note)
 
-        Dim cnt As Integer = 0
         Dim result As List(Of OP_Case_Note) = Nothing
 
         Dim oOP_Case_Note As OP_Case_Note = Nothing
@@ -355,7 +353,6 @@ Partial Public Class DAL_Roster
         End Try
     End Sub
     Public Function Set_client_Note(ByVal Recordno As String, ByVal Note As String) As Boolean
-        Dim result = False
         Dim Token As Security_Token = Nothing
         Try
             Token = Check_Security_Token(Recordno)
@@ -381,8 +378,7 @@ Partial Public Class DAL_Roster
                 SqlConn.Close()
                 SqlConn.Dispose()
             End Using
-            result = True
-            Return result
+            Return True
 
 
         Catch ex As Exception
@@ -402,7 +398,7 @@ Partial Public Class DAL_Roster
         End If
 
         SqlStmt = "SELECT DISTINCT upper(Description) as Description,Domain FROM DataDomains WHERE " & Criteria & " ORDER BY domain, Description"
-        Dim cnt As New List(Of DataDomain2)
+        Dim domainList As New List(Of DataDomain2)
 
         Try
             Using Sqlconn2 As SqlConnection = GetConnection()
@@ -415,7 +411,7 @@ Partial Public Class DAL_Roster
                             Dim DD As New DataDomain2
                             DD.Domain = Trim(SqlDataReader("domain"))
                             DD.Description = Trim(SqlDataReader("Description"))
-                            cnt.Add(DD)
+                            domainList.Add(DD)
                         End If
                     End While
 
@@ -427,12 +423,11 @@ Partial Public Class DAL_Roster
         Catch ex As Exception
             gen_seting.Error_Log("Mobile Time And Attendance", "DAL_Roster", "GetDomain_with_Criteria", "User:" & Token.User & vbNewLine & ex.ToString)
         End Try
-        Return cnt
+        Return domainList
     End Function
     Public Function StartJob(ByVal Recordno As String, ByVal cancel As Boolean,
                              ByVal timeStamp As String, ByVal latitude As String,
                              ByVal longitude As String, ByVal location As String) As Boolean
-        Dim result As Boolean
         Dim Token As Security_Token = Nothing
 
         Token = Check_Security_Token(Recordno)

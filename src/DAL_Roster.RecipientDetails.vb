@@ -410,9 +410,8 @@ Partial Public Class DAL_Roster
         If MobileFutureLimit = "" Then
             MobileFutureLimit = "15"
         End If
-        Dim cocostring = st.User
-        Dim _Roster As Shift_Goals = Nothing
-        Dim _RosterList As New List(Of Shift_Goals)
+        Dim _ShiftGoal As Shift_Goals = Nothing
+        Dim _ShiftGoalList As New List(Of Shift_Goals)
         Try
             SqlStmt = "get_Service_wise_Shift_goals"
             Using cn As SqlConnection = GetConnection()
@@ -423,11 +422,11 @@ Partial Public Class DAL_Roster
                     cn.Open()
                     Dim oreader As SqlDataReader = cmd.ExecuteReader()
                     Do While oreader.Read
-                        _Roster = New Shift_Goals()
-                        _Roster.AccountNo = NullToStr(oreader("AccountNo"), False, False, 0, "-")
-                        _Roster.Service_Type = NullToStr(oreader("Service_Type"), False, False, 0, "-")
-                        _Roster.Shift_Goal = NullToStr(oreader("Shift_Goal"), False, False, 0, "-")
-                        _RosterList.Add(_Roster)
+                        _ShiftGoal = New Shift_Goals()
+                        _ShiftGoal.AccountNo = NullToStr(oreader("AccountNo"), False, False, 0, "-")
+                        _ShiftGoal.Service_Type = NullToStr(oreader("Service_Type"), False, False, 0, "-")
+                        _ShiftGoal.Shift_Goal = NullToStr(oreader("Shift_Goal"), False, False, 0, "-")
+                        _ShiftGoalList.Add(_ShiftGoal)
                     Loop
                 End Using
                 cn.Close()
@@ -436,7 +435,7 @@ Partial Public Class DAL_Roster
         Catch ex As Exception
             gen_seting.Error_Log("Time & Attendance", "DAL_Roster", "get_Service_wise_Shift_goals", "User:" & st.User & vbNewLine & ex.ToString)
         End Try
-        Return _RosterList
+        Return _ShiftGoalList
     End Function
 
 

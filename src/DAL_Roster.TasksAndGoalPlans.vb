@@ -163,7 +163,6 @@ Partial Public Class DAL_Roster
             Return Nothing
         End If
 
-        Dim dt = New DataTable
         Dim list As New List(Of PlanGaols)
         Dim plan As PlanGaols
         Try

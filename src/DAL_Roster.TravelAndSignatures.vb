@@ -20,7 +20,6 @@ Partial Public Class DAL_Roster
         End If
         Dim user As String = token.User
         Dim TotalKM As Double = Convert.ToDouble(EndKM) - Convert.ToDouble(StartKm)
-        Dim TotalkM_Paid As Double
         Dim ChargesRule As New TravelInfo
         Dim charge As Integer = 0
 
@@ -39,7 +38,7 @@ Partial Public Class DAL_Roster
 
         Dim servicetype As String = ""
         Dim shift_type As String = "0"
-        Dim SqlStmt_tmp As String = ""
+        Dim activity_code As String = ""
         Dim lookup_serice_type_field_name As String = ""
         Try
             If IsNothing(Mobile_Device) Or (Mobile_Device = "" And Charge_Type = "Chargeable") Then
@@ -82,20 +81,20 @@ Partial Public Class DAL_Roster
                         client_code = MyREAD1.Item("Client Code")
 
                         program = MyREAD1.Item("program")
-                        SqlStmt_tmp = NullToStr(MyREAD1.Item("Service_Type"))
+                        activity_code = NullToStr(MyREAD1.Item("Service_Type"))
                     End If
-                    If SqlStmt_tmp = "" Then
-                        SqlStmt_tmp = servicetype
+                    If activity_code = "" Then
+                        activity_code = servicetype
                     End If
                     If Not MyREAD1.IsClosed Then MyREAD1.Close()
                 End Using
                 MyCON.Close()
                 MyCON.Dispose()
             End Using
-            If SqlStmt_tmp = "" Then
-                SqlStmt_tmp = servicetype
+            If activity_code = "" Then
+                activity_code = servicetype
             End If
-            GetBillingRate(client_code, SqlStmt_tmp, bill_rate, pay_unit, pay_rate, program, mbw_sleepover_shift, mbw_sleepover_shfit_units)
+            GetBillingRate(client_code, activity_code, bill_rate, pay_unit, pay_rate, program, mbw_sleepover_shift, mbw_sleepover_shfit_units)
             Select Case Travel_Type
                 Case "TRAVEL WITHIN"
                     If Charge_Type = "Chargeable" Then
@@ -245,17 +244,16 @@ Partial Public Class DAL_Roster
     Public Function byteArrayToImage(byteArrayIn() As Byte) As Image
 
         Dim ms = New MemoryStream(byteArrayIn)
-        Dim returnImage = Image.FromStream(ms)
-        Return returnImage
+        Return Image.FromStream(ms)
     End Function
 
     Public Function Save_Roster_Signature(ByVal Signature As Byte(), ByVal RecordNo As String) As Boolean
-        Dim dd As Byte()
+        Dim ResizedSignature As Byte()
         Try
             Dim bmpOrg As Bitmap = byteArrayToImage(Signature)
             Dim bmpResized As New Bitmap(bmpOrg, New Size(64, 32))
             bmpOrg.Dispose()
-            dd = imageToByteArray(bmpResized)
+            ResizedSignature = imageToByteArray(bmpResized)
             bmpResized.Save(HttpContext.Current.Server.MapPath("~") & "\WebDocs\f1.jpeg")
             bmpResized.Dispose()
         Catch ex As Exception
@@ -267,7 +265,7 @@ Partial Public Class DAL_Roster
             Using MyCON As SqlConnection = GetConnection()
                 Using MyCMD As New SqlCommand(SqlStmt, MyCON)
                     MyCON.Open()
-                    MyCMD.Parameters.AddWithValue("@img", dd)
+                    MyCMD.Parameters.AddWithValue("@img", ResizedSignature)
                     MyCMD.Parameters.AddWithValue("@RecordNo", If(RecordNo, ""))
                     If MyCMD.ExecuteNonQuery > 0 Then
                         Return True

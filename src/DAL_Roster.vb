@@ -337,7 +337,6 @@ Partial Public Class DAL_Roster
         Else
             Return Nothing
         End If
-        Dim un As String = _Token.User
 
         Dim findList As New List(Of Roster_Info)
         Try

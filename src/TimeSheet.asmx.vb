@@ -112,11 +112,7 @@ Public Class TimeSheet
     Public Function getProgram_Recipients(ByVal StaffCode As String, MobileFutureLimit As String) As List(Of Program_Recipient)
         Dim r_Module As New DAL_Roster
 
-        Dim r As List(Of Program_Recipient)
-
-        r = r_Module.getProgram_Recipients(StaffCode, MobileFutureLimit)
-
-        Return r
+        Return r_Module.getProgram_Recipients(StaffCode, MobileFutureLimit)
 
     End Function
 
@@ -130,13 +126,11 @@ Public Class TimeSheet
     <WebMethod()>
     Public Function getRoster(ByVal Recordno As String) As String
 
-        Dim r As Roster_Info = Nothing
         Dim R_Module As New DAL_Roster
-        r = R_Module.getRoster(Recordno)
 
         Dim serializer As New JavaScriptSerializer()
 
-        Return serializer.Serialize(r)
+        Return serializer.Serialize(R_Module.getRoster(Recordno))
 
     End Function
 
